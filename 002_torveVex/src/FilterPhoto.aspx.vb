@@ -1,0 +1,36 @@
+Option Compare Text
+Imports System.Data.SqlClient
+Imports System.WEb.UI.WebControls
+Imports RALRAREX.Controls.PhotoEngine
+
+Public Class FilterPhoto
+    Inherits iChangePage
+
+#Region " Web Form Designer Generated Code "
+
+    'This call is required by the Web Form Designer.
+    <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+
+    End Sub
+
+    'NOTE: The following procedure is required by the Web Form Designer
+    'It can be modified using the Web Form Designer.  
+    'Do not modify it using the code editor.
+    Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
+        'CODEGEN: This method call is required by the Web Form Designer
+        'Do not modify it using the code editor.
+        InitializeComponent()
+    End Sub
+
+#End Region
+
+    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ' Put user code to initialize the page here
+        Prerender()
+        Dim OEpage As New MelvoLio.mediaClassEdit(Request("material_id"))
+        Dim filter As String = Request("FilterName")
+        OEpage.applyFilter(filter)
+        Response.Redirect("photo.aspx?material_id=" & Request("material_id"))
+    End Sub
+
+End Class

@@ -1,0 +1,3 @@
+Imports System.Windows.Forms.InputLanguageChangingEventArgs
+Public Class Form
+End Class

@@ -1,0 +1,31 @@
+Option Compare Text
+Option Strict Off
+Option Explicit On
+
+
+Public Class chart_ads
+	Inherits iChangePage
+	
+	
+	Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
+		'CODEGEN: This method call is required by the Web Form Designer
+		'Do not modify it using the code editor.
+		InitializeComponent()
+	End Sub
+	
+#Region " Web Form Designer Generated Code "
+	
+	'This call is required by the Web Form Designer.
+	<System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+		
+	End Sub
+	
+	
+	
+#End Region
+	
+	Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+		
+	End Sub
+	
+End Class

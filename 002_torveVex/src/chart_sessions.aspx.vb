@@ -1,0 +1,126 @@
+Option Compare Text
+Option Strict Off
+Option Explicit On 
+Imports System.Web.UI.WebControls
+Public Class chart_sessions
+    Inherits torveVex.iChangePage
+
+#Region " Web Form Designer Generated Code "
+
+    'This call is required by the Web Form Designer.
+    <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+
+    End Sub
+    Protected WithEvents reportTable As Repeater
+    Public total_pages
+    'NOTE: The following procedure is required by the Web Form Designer
+    'It can be modified using the Web Form Designer.  
+    'Do not modify it using the code editor.
+    Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
+        'CODEGEN: This method call is required by the Web Form Designer
+        'Do not modify it using the code editor.
+        InitializeComponent()
+    End Sub
+
+#End Region
+
+    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Prerender()
+        Response.Buffer = True
+        Response.CacheControl = "Private"
+        Response.Expires = -100000
+        Server.ScriptTimeout = 99999
+
+        Dim date_format = Request("date_format")
+        Dim objRec As TaldaTo.Recordset
+        Dim filter_mode, thefilter, mailer, wrap, sql, reporter, visit_date
+        Dim theday = Request("theday")
+        Dim themonth = Request("themonth")
+        Dim theyear = Request("theyear")
+        Dim week_id = Request("week_id")
+        Dim site_id As Integer
+
+        If week_id = "" Then
+            week_id = "0"
+        End If
+
+        site_id = Session("site_id")
+        Dim xtable_name As String
+        xtable_name = Request("xtable_name")
+        If Not System.Text.RegularExpressions.Regex.IsMatch(xtable_name & "", "\A\w+\z") Then
+            Exit Sub
+        End If
+
+        filter_mode = Request("filter_mode")
+        thefilter = Request("thefilter")
+        mailer = Request("mailer")
+
+        objRec = New TaldaTo.Recordset
+
+        sql = "SELECT session_id, min( date_entered) AS in_date "
+        sql = sql & " , max( date_entered) AS out_date, "
+        sql = sql & " (max( date_entered)-min( date_entered)) as  session_time"
+        sql = sql & "  FROM  " & xtable_name
+        sql = sql & " WHERE ( site_id = " & site_id & " ) and "
+        sql = sql & " theyear=" & Val(theyear)
+
+        reporter = New MJLOG.reporter
+        reporter.date_format = date_format
+        sql = sql & reporter.generateWhere(filter_mode, xtable_name, theday, themonth, week_id, thefilter, mailer)
+
+        sql = sql & "  GROUP BY   session_id order by (max( date_entered)-min( date_entered))  desc"
+        total_pages = 0
+        Dim total_requests = 0
+        Dim session_timer
+
+        objRec.connectionString = Session("connectionStringLOG")
+        objRec.open(sql)
+        Do While Not objRec.eof()                     'Start the data loop
+
+            ' GET THE USER TIMER
+            objRec("session_timer") = CallTimeSeconds(objRec("in_date"), objRec("out_date"))
+
+            objRec.movenext()
+        Loop
+
+        objRec.movefirst()
+        If Not objRec.eof Then
+            reportTable.DataSource = objRec.data
+            reportTable.DataBind()
+        End If
+
+        objRec.close()
+        objRec = Nothing
+
+    End Sub
+
+'
+'	DISPLAY THE USER TIMER	
+'
+Function CallTimeSeconds(StartTime As Date, EndTime As Date)
+
+    Dim elapsedTime As TimeSpan
+    Dim ElapsedMinutes, ElapsedSeconds
+    Dim inHour, inMinute, inSecond
+    Dim outHour, outMinute, outSecond
+
+    elapsedTime = New TimeSpan()
+    elapsedTime = EndTime.Subtract(StartTime)
+
+    inHour = Hour(StartTime)
+    inMinute = Minute(StartTime)
+    inSecond = Second(StartTime)
+
+    outHour = Hour(EndTime)
+    outMinute = Minute(EndTime)
+    outSecond = Second(EndTime)
+
+    inSecond = (inSecond + (inMinute * 60)) + (inHour * 60 * 60)
+    outSecond = (outSecond + (outMinute * 60)) + (outHour * 60 * 60)
+
+    ElapsedSeconds = (outSecond - inSecond)
+
+    CallTimeSeconds = elapsedTime.ToString()
+End Function
+
+End Class

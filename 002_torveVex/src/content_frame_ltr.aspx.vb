@@ -1,0 +1,33 @@
+Imports Microsoft.Win32
+Public Class content_frame_ltr
+    Inherits iChangePage
+
+    Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
+        'CODEGEN: This method call is required by the Web Form Designer
+        'Do not modify it using the code editor.
+        InitializeComponent()
+    End Sub
+
+#Region " Web Form Designer Generated Code "
+
+    'This call is required by the Web Form Designer.
+    <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+
+    End Sub
+
+    'This placeholder declaration is required by the Web Form Designer.
+    Private designerPlaceholderDeclaration As System.Object
+
+#End Region
+
+
+    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        'Put user code to initialize the page here
+
+        Prerender()
+
+        Me.DataBind()
+
+    End Sub
+
+End Class
