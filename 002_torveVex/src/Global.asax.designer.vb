@@ -15,7 +15,7 @@ Public Class iChangeGlobal
 
     Private _license_validation As Boolean
     Private _Culture As String
-    Private Shared _iChangePages As Hashtable
+    Private Shared _iChangePages As Hashtable = Hashtable.Synchronized(New Hashtable)
 
 #Region "PagesCache"
     Public Shared Property iChangePages(ByVal key As String) As String
@@ -66,8 +66,6 @@ Public Class iChangeGlobal
 
         'This call is required by the Web Form Designer.
         InitializeComponent()
-        'Init Cache
-        _iChangePages = New Hashtable
     End Sub
 
     'NOTE: The following procedure is required by the Web Form Designer

@@ -97,33 +97,32 @@ Public Class NoTemplate
                 If info.Item("image1").ToString = "" Then
                     Simage1.Visible = False
                 Else
-                    ' An empty image name hides its preview. Otherwise the URL is images_folder
-                    ' plus the name, e.g. "img" and "a.jpg" give "img/a.jpg".
-                    Simage1.src = Application.Item("images_folder") & "/" & info.Item("image1")
+                    ' An empty image name hides its preview; the preview adds images_folder.
+                    Simage1.src = info.Item("image1")
                 End If
                 '''''''''image 2
                 If info.Item("image2").ToString = "" Then
                     Simage2.Visible = False
                 Else
-                    Simage2.src = Application.Item("images_folder") & "/" & info.Item("image2")
+                    Simage2.src = info.Item("image2")
                 End If
                 '''''''''image 3
                 If info.Item("image3").ToString = "" Then
                     Simage3.Visible = False
                 Else
-                    Simage3.src = Application.Item("images_folder") & "/" & info.Item("image3")
+                    Simage3.src = info.Item("image3")
                 End If
                 '''''''''image 4
                 If info.Item("image4").ToString = "" Then
                     Simage4.Visible = False
                 Else
-                    Simage4.src = Application.Item("images_folder") & "/" & info.Item("image4")
+                    Simage4.src = info.Item("image4")
                 End If
                 '''''''''image 5
                 If info.Item("image5").ToString = "" Then
                     Simage5.Visible = False
                 Else
-                    Simage5.src = Application.Item("images_folder") & "/" & info.Item("image5")
+                    Simage5.src = info.Item("image5")
                 End If
                 '''''''''Page Images'''''''''''''''''
 
@@ -164,12 +163,12 @@ Public Class NoTemplate
         Return pageid
     End Function
     ''' <summary>
-    ''' Writes the posted values to the row matching the session's site and language and the given
+    ''' Writes the posted values to the row matching the session's site and the given
     ''' id. If no row matches, nothing is written. An omitted id becomes 0.
     ''' </summary>
     Function InfoUpdate(Optional ByVal info_id As Integer = Nothing)
         Dim sqli As String
-        sqli = "select info_link,info_type,sort,page_password,page_keywords,form_id,asp_template, info_title,main_page,menu_view,default_page,news_item,main_page_list_item from drarario_info where site_id=" & Session.Item("site_id") & " and language_id=" & Session.Item("language_id") & "  and info_id=" & info_id
+        sqli = "select info_link,info_type,sort,page_password,page_keywords,form_id,asp_template, info_title,main_page,menu_view,default_page,news_item,main_page_list_item from drarario_info where site_id=" & Session.Item("site_id") & "  and info_id=" & info_id
         Dim req As New torveVex.TaldaTo.Recordset
         req.open(sqli, True)
         If req.eof = False Then
@@ -228,6 +227,7 @@ Public Class NoTemplate
             req.Item("image5") = Request.Form.Item("image5")
 
             req.update()
+            Call New MJgenerator.proccessor().ClearCache(info_id)
         End If
         req.close()
         req = Nothing

@@ -96,6 +96,7 @@ Public Class browsers
 		sql = sql & " and site_id=" & Val(site_id)
 		
 		objR = New MJLOG.reporter
+		objR.date_format = date_format
 		sql = sql & objR.generateWhere(filter_mode, xtable_name, theday, themonth, week_id, thefilter, mailer)
 		
 		sql = sql & " GROUP BY Browser_version "

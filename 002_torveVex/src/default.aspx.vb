@@ -38,7 +38,7 @@ Public Class _default1
 		PageState()
 
 	End Sub
-	Private Sub LNGlist_Change(ByVal sender As Object, ByVal e As EventArgs)
+	Protected Sub LNGlist_Change(ByVal sender As Object, ByVal e As EventArgs)
 		Dim lngName As String = LNGlist.SelectedItem.Value
 		Response.Cookies("managerCulture").Value = lngName
 	End Sub

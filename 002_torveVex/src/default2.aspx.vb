@@ -85,7 +85,6 @@ Public Class _default2 : Inherits iChangePage
         Else
             site_id = Session("site_id")
         End If
-        site_id = 1
 
 
         Dim Xtable_name As Object = Request("Xtable_name")
@@ -94,7 +93,7 @@ Public Class _default2 : Inherits iChangePage
         End If
 
 
-        date_format = Request("dateformat")
+        date_format = Request("date_format")
 
 
         Dim from_day, from_week, from_month As Object
@@ -118,9 +117,11 @@ Public Class _default2 : Inherits iChangePage
             Dim rs00 As New TaldaTo.Recordset
             Dim DATAfld As Object
 
+            rs00.connectionString = Session("connectionStringLOG")
             rs00.open(sql, , )
 
             Dim rs01 As New TaldaTo.Recordset
+            rs01.connectionString = Session("connectionStringLOG")
             sql = "select * from drarario_counterx_archive where serial=0"
             rs01.open(sql, , )
             While Not rs00.eof
@@ -128,8 +129,8 @@ Public Class _default2 : Inherits iChangePage
                 rs01.addnew()
 
 
-                For Each dataFld In rs00.data
-                    rs01(dataFld.name) = dataFld.value
+                For Each dataFld In rs00.Rows.Values
+                    If Not IsDBNull(dataFld.value) Then rs01(dataFld.key) = dataFld.value
                 Next
                 rs01.update()
 
@@ -151,7 +152,7 @@ Public Class _default2 : Inherits iChangePage
             theyear = DateAndTime.Year(ReportDate)
             themonth = DateAndTime.Month(ReportDate)
             theday = DateAndTime.Day(ReportDate)
-            week_id = DatePart(DateInterval.WeekOfYear, ReportDate, FirstDayOfWeek.System, FirstWeekOfYear.Jan1)
+            week_id = DatePart(DateInterval.WeekOfYear, ReportDate, Microsoft.VisualBasic.FirstDayOfWeek.System, FirstWeekOfYear.Jan1)
 
             'get some site attributes
             Xsite_url = sInfo.site_url(site_id)
@@ -159,6 +160,9 @@ Public Class _default2 : Inherits iChangePage
             report.Xtable_name = Xtable_name
             report.filter_mode = filter_mode
             report.thefilter = theFilter
+            report.day = theday
+            report.month = themonth
+            report.year = theyear
 
             report.generalReport(date_format, ReportDate)
 
@@ -288,6 +292,7 @@ Public Class panel : Inherits iChangePage
         End If
 
 
+        theyearVal = Val(Request("theyear")) : thedayVal = Val(Request("theday")) : themonthVal = Val(Request("themonth"))
         theyear.Items.Clear()
 
         Dim listItem0 As New ListItem
@@ -354,6 +359,7 @@ Public Class panel : Inherits iChangePage
             Return
         End If
         Session("connectionStringLOG") = ConfigurationSettings.AppSettings("connectionStringLOGbase").ToString & Application("application_data") & selectedDB
+        IDE.DBlist(Me.DBlistBox)
     End Sub
 
 
@@ -463,7 +469,7 @@ Public Class reports : Inherits iChangePage
             theyear = Year(ReportDate)
             themonth = Month(ReportDate)
             theday = Day(ReportDate)
-            week_id = DatePart(DateInterval.WeekOfYear, ReportDate, FirstDayOfWeek.System, FirstWeekOfYear.Jan1)
+            week_id = DatePart(DateInterval.WeekOfYear, ReportDate, Microsoft.VisualBasic.FirstDayOfWeek.System, FirstWeekOfYear.Jan1)
 
             'get some site attributes
             Xsite_url = Application("site_url")

@@ -53,7 +53,7 @@ Public Class files
         While Not table.eof
             filesStr = Split(table("file_name"), "@")
             If UBound(filesStr) > 0 Then
-                table("file_name") = filesStr(1)
+                table.Rows("file_name").value = filesStr(1)
             End If
             table.movenext()
         End While

@@ -182,6 +182,7 @@ Public Class images_panel
 
                 IMGobj = New MelvoLio.mediaClass(myRec2("material_id"))
                 myThumb_str = IMGobj.material_thumb(myRec2("file_name"))
+                IMGobj.filePath = ""
                 myFULL_str = IMGobj.material_string(Application("activeDomain") & "/" & Application("images_folder") & "/" & myRec2("file_name"))
                 ' These extra columns are filled on each row before the recordset's data is bound
                 ' to imageList.

@@ -46,7 +46,7 @@ Public Class mailing_list_information
 			End If
 			rst.Item("list_name") = Request.Form.Item("list_name")
 			rst.Item("list_description") = Request.Form.Item("list_description")
-			rst.Item("site_id") = Application.Item("site_id")
+			rst.Item("site_id") = Session("site_id")
 			rst.returnValue = "list_id"
 			rst.update(True)
 

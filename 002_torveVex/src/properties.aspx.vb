@@ -88,6 +88,7 @@ Public Class properties
         ' back with its new id.
         If Request("validate") = "1" Then
             info_id = InfoUpdate(info_id)
+            Call New MJgenerator.proccessor().ClearCache(info_id)
         End If
         If info_id <> 0 Then
             GetData = New InfoItem()
@@ -109,7 +110,7 @@ Public Class properties
 
         '##########START FILLING THE IMAGE FORM #################
 
-        If Not IsDBNull(info_id) And Not info_id = 0 And Not info("publish") = Nothing Then
+        If Not IsDBNull(info_id) And Not info_id = 0 And Not info("publish") Is Nothing Then
             app.FolderList(info_type, info("info_type"), info("language_id"))
             app.TPLList(asp_template, info("asp_template"))
             app.LanguageList(LanguageList, info("language_id"))
@@ -142,6 +143,7 @@ Public Class properties
                     app.LanguageList(LanguageList, rs("language_id"))
                 End If
                 app.TPLList(asp_template, rs("asp_template").ToString())
+                rs.close()
             Else
                 app.FolderList(info_type, 0, 0)
                 app.TPLList(asp_template, 0)
@@ -235,10 +237,8 @@ Public Class properties
         End If
         '##########END TEXT FORM   ################
         Dim db As Object, metasql As String
-        ' The left join lists meta names with this page's value, plus meta names that no page has
-        ' a value for yet, with a null value.
-        metasql = "select drarario_meta.meta_name,drarario_meta.meta_id,meta_value from drarario_meta LEFT JOIN drarario_info_meta on drarario_meta.meta_id=drarario_info_meta.meta_id "
-        metasql &= " WHERE (drarario_info_meta.info_id=" & info_id & ") OR (drarario_info_meta.info_id is null)"
+        ' The left join lists every meta name with this page's value, or a null value.
+        metasql = "select drarario_meta.meta_name,drarario_meta.meta_id,meta_value from drarario_meta LEFT JOIN drarario_info_meta on drarario_meta.meta_id=drarario_info_meta.meta_id and drarario_info_meta.info_id=" & info_id
         db = New Recordset()
         db.open(metasql)
         ' With no meta rows the repeater is left unbound.
@@ -388,6 +388,7 @@ Public Class properties
                 End If
                 j += 1
             End If
+            If InStr(1, de.Key.ToString(), "Text", CompareMethod.Text) = 1 And Not Request.Form(de.Key & "_SRC_" & info_id) Is Nothing Then rs(de.Key) = Request.Form(de.Key & "_SRC_" & info_id)
         Next
         rs.returnValue = "info_id"
         rs.update(True)

@@ -53,8 +53,9 @@ Public Class properties_type
 		strSql = "select max(info_type) as max_info_type from drarario_info_type where site_id=" & site_id
 
 		Dim rs1 as new Recordset
-		newinfo_type = rs1.getResult(strsql, Nothing)
-		rs1 = Nothing
+		rs1.open(strSql, False, False)
+		newinfo_type = rs1("max_info_type")
+		rs1.close()
 
 		if newinfo_type > 0 then 
 			newinfo_type = newinfo_type + 1
@@ -164,8 +165,9 @@ Public Class properties_type
 			rs.update("")
 			rs.close()
 
-			strSql = "update drarario_info set language_id=" & Language_id & " where info_type=" & CLng(Iinfo_type)
+			strSql = "update drarario_info set language_id=" & Language_id & " where info_type=" & CLng(Iinfo_type) & " and site_id=" & Session("site_id")
 			rs.execute(strSql)
+			Call New MJgenerator.proccessor().ClearCache()
 
 			If new_info_type Then
 				Mscript.Text = "<script language=javaScript>top.addTreeNode(" & ScriptNumber(Fparent_id) & "," & type_id & "," & ScriptNumber(Iinfo_type) & ",0);</script>"
@@ -200,7 +202,7 @@ Public Class properties_type
 				if folder("image1") = "" then 
 					Simage1.visible=false
 				else
-					Simage1.src = application("images_folder") & "/" & folder("image1")
+					Simage1.src = folder("image1")
 				end if
 			Catch
 			End Try
@@ -208,7 +210,7 @@ Public Class properties_type
 			if folder("image2") = "" then
 				Simage2.visible=false
 			else
-				Simage2.src = application("images_folder") & "/" & folder("image2")
+				Simage2.src = folder("image2")
 			end if
 			Catch
 			End Try
@@ -217,7 +219,7 @@ Public Class properties_type
 				if folder("image3") = "" then 
 					Simage3.visible=false
 				else
-					Simage3.src = application("images_folder") & "/" & folder("image3")
+					Simage3.src = folder("image3")
 				end if
 			Catch
 			End Try

@@ -327,7 +327,7 @@ Public Class main_chart
 
                     Dim col = devlAR(i)
 
-                    Response.Write("<set name='" & recordset("theday") & "/" & recordset("themonth") & "' link=""javascript:filter('theday'," & i & ");"" value='" & recordset("number_of_visits") & "' color='" & col & "'/>")
+                    Response.Write("<set name='" & recordset("theday") & "/" & recordset("themonth") & "' link=""javascript:filter('theday'," & recordset("theday") & ");"" value='" & recordset("number_of_visits") & "' color='" & col & "'/>")
 
                     i = i + 1
 
@@ -340,7 +340,7 @@ Public Class main_chart
 
                     Dim col = devlAR(i)
 
-                    Response.Write("<set name='" & recordset("theday") & "' link=""javascript:filter('theday'," & i & ");"" value='" & recordset("number_of_visits") & "' color='" & col & "'/>")
+                    Response.Write("<set name='" & recordset("theday") & "' link=""javascript:filter('theday'," & recordset("theday") & ");"" value='" & recordset("number_of_visits") & "' color='" & col & "'/>")
 
                     i = i + 1
 
@@ -354,7 +354,7 @@ Public Class main_chart
 
                     Dim col = devlAR(i)
 
-                    Response.Write("<set name='" & recordset("themonth") & "' link=""javascript:filter('themonth'," & i & ");"" value='" & recordset("number_of_visits") & "' color='" & col & "'/>")
+                    Response.Write("<set name='" & recordset("themonth") & "' link=""javascript:filter('themonth'," & recordset("themonth") & ");"" value='" & recordset("number_of_visits") & "' color='" & col & "'/>")
 
                     i = i + 1
 
@@ -362,7 +362,7 @@ Public Class main_chart
                 End While
 
         End Select
-
+        Response.Write(" </graph>")
 
         recordset.close()
         recordset = Nothing
@@ -446,7 +446,8 @@ Public Class session_route
         Dim theyear = Request("theyear")
         Dim week_id = Request("week_id") : If week_id = "" Then week_id = "0"
         Dim site_id = Request("site_id")
-        Dim xtable_name = Request("xtable_name")
+        Dim xtable_name = Regex.Replace("" & Request("xtable_name"), "\W", "")
+        If xtable_name = "" Then xtable_name = "drarario_counterx"
 
         Dim filter_mode
         filter_mode = Request("filter_mode")
@@ -457,7 +458,7 @@ Public Class session_route
         Dim sql As Object, recordset As TaldaTo.recordset
 
 
-        sql = "SELECT info_title, file_name , date_entered FROM drarario_counterX "
+        sql = "SELECT info_title, file_name , date_entered FROM " & xtable_name & " "
         sql = sql & " WHERE "
         sql = sql & " session_id='" & Replace(session_id, "'", "''") & "'"
         sql = sql & " ORDER BY date_entered DESC"

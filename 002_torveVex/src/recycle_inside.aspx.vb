@@ -49,7 +49,7 @@ Public Class recycle_inside
 				sql = "delete from drarario_info_recycle where info_id=" & CLng(info_id) & " and site_id=" & Session("site_id")
 				rs.execute(sql)
 			Else
-				sql = "delete from drarario_info_recycle "
+				sql = "delete from drarario_info_recycle where site_id=" & Session("site_id")
 				rs.execute(sql)
 			End if
 		
@@ -68,8 +68,8 @@ Public Class recycle_inside
 				Dim f as IDictionaryEnumerator=rs.FieldEnumarator
 				
 				While f.movenext()
-					If not f.key="serial" and not f.key="date_changed" and not f.key="info_id" then
-						If not rs(f.key) = Nothing then
+					If not f.key="serial" and not f.key="date_changed" then
+						If not rs(f.key) Is Nothing then
 							dest(f.key) = rs(f.key)
 						End if		
 					End if
@@ -83,7 +83,7 @@ Public Class recycle_inside
 			Else
 				'restore all
 				strSql="select * from drarario_info_recycle where site_id=" & Session("site_id")
-				rs.open(strSql,True,False)
+				rs.open(strSql,True,True)
 				While not rs.eof
 
 					strSql="select * from drarario_info where site_id=" & Session("site_id")
@@ -95,7 +95,7 @@ Public Class recycle_inside
 				
 					While f.movenext()
 						If not f.key="serial" and  not f.key="date_changed" then
-							If not rs(f.key) = Nothing then
+							If not rs(f.key) Is Nothing then
 								dest(f.key) = rs(f.key)
 							End if		
 						End if

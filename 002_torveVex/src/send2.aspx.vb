@@ -43,7 +43,7 @@ Public Class send2
         Dim content, content_base, page_url As String
         Dim mail_body As String
         Dim attachments_array
-        Dim attach_path() As IList
+        Dim attach_path As New ArrayList
         list_id = Request("list_id")
         email_id = Request("email_id")
         subscription_id = Request("subscription_id")
@@ -64,17 +64,17 @@ Public Class send2
         Response.Write("<html><head><meta http-equiv=""Content-Type"" content=""text/html; charset=" & Session("InterfaceEncoding") & """><link rel=""stylesheet"" href=""/upload/design.css"" type=""text/css""></head><body bgcolor=""#FFFFFF"" text=""#000000"">")
         If Not Request("attachments") = "" Then
             attachments_array = Split(Request("attachments"), ",")
-            rs = Server.CreateObject("ADODB.recordset")
+            rs = New TaldaTo.Recordset
             Dim i As Integer
             For i = 0 To UBound(attachments_array) Step 1
                 sql = "select file_path,file_name from drarario_mail_attachments where attachment_id=" & CLng(Val(Trim(attachments_array(i))))
                 rs.open(sql, False, False)
                 If Not rs.eof Then
-                    attach_path.SetValue(rs("file_path"), i)
+                    attach_path.Add(rs("file_path"))
                 End If
                 rs.close()
             Next i
-            rs = Nothing
+            rs = New TaldaTo.Recordset
         End If
 
         If Not log_id = "" Then
@@ -188,13 +188,14 @@ Public Class send2
                     objMail.UrlContentBase = page_url
                     objMail.BodyEncoding = mail_encoding
                 End If
-                If Not Request("attachments") = "" Then
-                    objMail.Attachments.Add(attach_path)
-                End If
+                For Each path As String In attach_path
+                    objMail.Attachments.Add(New MailAttachment(path))
+                Next
 
                 Response.Flush()
                 ' Send the message to the recipient
                 SmtpMail.SmtpServer = Application("smtpserver")
+                objMail.Fields("http://schemas.microsoft.com/cdo/configuration/smtpserverport") = Application("smtpserverport")
                 Try
                     SmtpMail.Send(objMail)
                 Catch
@@ -222,6 +223,7 @@ Public Class send2
             End If
         Else
             Response.Write("Mail Task Complete")
+            rs.PageSize = 0
             sql = "select * from drarario_mail_log WHERE log_id=" & CLng(Val(log_id))
             rs.open(sql, True, False)
             If rs.eof = False Then

@@ -52,13 +52,14 @@ Public Class send_mail
             '*SMTP MAIL CODE
             '****************************************************
             objEMail = New System.Web.Mail.MailMessage
-            objEMail.From = "iChange Reports"
+            objEMail.From = sTo
             objEMail.To = sTo
             objEMail.Subject = jMailSubject
             objEMail.Body = jMailBody
             objEMail.BodyFormat = System.Web.Mail.MailFormat.Html
-            objEMail.Attachments.Add(Server.MapPath(Application("approot") & "/ic/site_stats/emails/report.html"))
+            objEMail.Attachments.Add(New System.Web.Mail.MailAttachment(Server.MapPath(Application("approot") & "/ic/site_stats/emails/report.html")))
             System.Web.Mail.SmtpMail.SmtpServer = Application("smtpserver")
+            objEMail.Fields("http://schemas.microsoft.com/cdo/configuration/smtpserverport") = Application("smtpserverport")
             '*****************************************************
             Try
                 System.Web.Mail.SmtpMail.Send(objEMail)

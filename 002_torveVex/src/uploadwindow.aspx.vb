@@ -41,7 +41,7 @@ Public Class uploadwindow
 #End Region
     Function AvailableFileName(ByVal pstrPath, ByVal pstrFileName) As String
         'make sure theres no overwite at temp dir
-        If File.Exists(pstrPath & "\" & pstrFileName) = True Then
+        If System.IO.File.Exists(pstrPath & "\" & pstrFileName) = True Then
             Dim Ext, ret, retStr
             ret = pstrFileName
             Ext = Mid(ret, InStrRev(ret, "."))
@@ -51,7 +51,7 @@ Public Class uploadwindow
             Dim santi As System.IO.File
             Do
                 fileCounter += 1
-            Loop Until File.Exists(pstrPath & "\" & retStr & "[" & fileCounter & "]" & Ext) = False
+            Loop Until System.IO.File.Exists(pstrPath & "\" & retStr & "[" & fileCounter & "]" & Ext) = False
             santi = Nothing
             Return retStr & "[" & fileCounter & "]" & Ext
         Else

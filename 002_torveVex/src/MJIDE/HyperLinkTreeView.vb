@@ -34,7 +34,7 @@ Public Class HyperlinkTreeView
         Dim recStr1 As String
         Dim rsObj As New Recordset
         ' Top-level categories are those whose parent_id is 0 or null, listed in their sort order.
-        recStr1 = "select info_type,type_id from drarario_info_type where (parent_id=0 or parent_id is null) and site_id=" & _curr.Application("site_id") & " order by sort"
+        recStr1 = "select info_type,type_id from drarario_info_type where (parent_id=0 or parent_id is null) and site_id=" & _curr.Session("site_id") & " order by sort"
         rsObj.open(recStr1, False, False)
         Dim treeStr As String
 
@@ -135,7 +135,7 @@ Public Class HyperlinkTreeView
         treeStr += "<table width=""100%"" cellpadding=""0"" cellspacing=""0"">"
 
         recStr = "select default_page, drarario_info.sort , drarario_info.language_id, drarario_info.info_type,info_title,info_id, publish from drarario_info "
-        recStr &= " where drarario_info.site_id=" & _context.Application("site_id")
+        recStr &= " where drarario_info.site_id=" & _context.Session("site_id")
         recStr &= " and drarario_info.info_type=" & info_type
         recStr &= " order by drarario_info.sort "
         Dim rsInfo As New Recordset

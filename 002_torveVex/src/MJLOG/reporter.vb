@@ -23,7 +23,7 @@ Public Class reporter
         If Not IsDate(older_date) Then
             Throw New ArgumentException("older_date is not a valid date.", "older_date")
         End If
-        strsql2 = "delete  from drarario_counterx  where site_id=" & _context.Session("site_id") & " and date_entered>#" & older_date & "#"
+        strsql2 = "delete  from drarario_counterx  where site_id=" & _context.Session("site_id") & " and date_entered<#" & older_date & "#"
         rs2 = New TaldaTo.Recordset
         rs2.connectionString = _context.Session("connectionStringLOG")
         rs2.execute(strsql2)
@@ -212,7 +212,7 @@ Public Class reporter
                 End If
 
             Case "week"
-                Dim thisweek As Object = DatePart(DateInterval.WeekOfYear, ReportDate, FirstDayOfWeek.System, FirstWeekOfYear.Jan1)
+                Dim thisweek As Object = DatePart(DateInterval.WeekOfYear, ReportDate, Microsoft.VisualBasic.FirstDayOfWeek.System, FirstWeekOfYear.Jan1)
                 strsql = " from " & Xtable_name
                 strsql = strsql & " WHERE week_id=" & thisweek & " and site_id=" & site_id & " and "
                 strsql = strsql & " theyear=" & this_year

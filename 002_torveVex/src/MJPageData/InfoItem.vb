@@ -228,6 +228,12 @@ Namespace MJPageData
 			End Set
 		End Property
 
+		Public ReadOnly Property Item(ByVal key As Object) As Object
+			Get
+				Return fields(key)
+			End Get
+		End Property
+
 	End Class
 
 	''' <summary>
@@ -260,7 +266,7 @@ Namespace MJPageData
 			End If
 		End Sub
 
-		Property fields(ByVal key As Object) As Object
+		Default Property fields(ByVal key As Object) As Object
 			Get
 				Try
 					If Not IsDBNull(_fields(key)) Then

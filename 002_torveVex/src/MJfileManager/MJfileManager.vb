@@ -28,7 +28,6 @@ Public Class fileManager
         Dim SQLSTR = "select  * from drarario_upload_folders where folder_id=" & CLng(folder_id)
         rs = New Recordset
         rs.open(SQLSTR, True)
-        rs.addnew()
         If Not rs.eof Then
             rs("parent_id") = parent_id
             rs.update()

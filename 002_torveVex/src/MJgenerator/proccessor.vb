@@ -35,7 +35,6 @@ End Function
         intSiteID = c.Application("site_id")
         If (InStr(c.Request.FilePath, "/" & c.Application("FolderSeperator") & "/") > 0 Or InStr(c.Request.FilePath, "mainpage.aspx") > 0) And InStr(c.Request.FilePath, ".axd") <= 0 Then
             'get page
-            If strQueryString = "" Then
                 Dim arrTemp = Split(FilePath, "/")
 
                 Dim dotPos As Integer = FilePath.LastIndexOf("/") + 1
@@ -46,10 +45,6 @@ End Function
                 End If
                 target_page = FilePath.Substring(dotPos, length)
                 c.Items("info_id") = target_page
-
-            Else
-                target_page = IIf(c.Items("info_id") = "", 1, c.Items("info_id"))
-            End If
             c.Items("OriginalURL") = c.Request.ServerVariables("URL")
             c.Items("OriginalQUERY_STRING") = c.Request.ServerVariables("QUERY_STRING")
             If c.Request.Headers("Generator") <> "iChange" And IsNothing(c.Request.Cookies("EditMode")) And c.Request.RequestType <> "POST" Then
@@ -114,14 +109,14 @@ End Function
         Dim s As String = c.Request.ServerVariables("QUERY_STRING")
         Dim passqs As String = c.Request("pass")
         If s <> "" And passqs <> "false" Then
-            cacheFileName = info_id & "_" & s
+            cacheFileName = c.Request.FilePath & "_" & s
             cacheFileName = Replace(cacheFileName, "&", "_")
             cacheFileName = Replace(cacheFileName, "=", "^")
             If s <> "" Then
                 target_url = target_url & "?" & s
             End If
         Else
-            cacheFileName = info_id
+            cacheFileName = c.Request.FilePath
         End If
         c.Response.Charset = c.Application("Encoding")
         Dim page_content
@@ -155,6 +150,7 @@ End Function
                 page_content = reader.ReadToEnd
                 reader.Close()
                 responseStream.Close()
+                iChangeGlobal.iChangePages(cacheFileName) = page_content
             Catch ex As WebException
                 myE = ex
                 c.Response.Write(myE.Message)
@@ -162,7 +158,6 @@ End Function
             objRequest = Nothing
             objWebResp = Nothing
             '/load from web
-            iChangeGlobal.iChangePages(cacheFileName) = page_content
         End If
         c.Response.Write(iChangeGlobal.iChangePages(cacheFileName))
         c.Response.End()

@@ -286,6 +286,7 @@ Namespace MJmail
             objMessage.BodyFormat = UMail.BodyFormat
             objMessage.BodyEncoding = UMail.BodyEncoding
             System.Web.Mail.SmtpMail.SmtpServer = context.Application("smtpserver")
+            objMessage.Fields("http://schemas.microsoft.com/cdo/configuration/smtpserverport") = context.Application("smtpserverport")
             Send(objMessage)
         End Sub
 

@@ -430,6 +430,14 @@ Public Class mediaClass
     Return imgsrc
   End Function
 
+  Public Function material_string(Optional ByVal fileName As String = "", Optional ByVal width As Integer = 0, Optional ByVal height As Integer = 0, Optional ByVal _id As String = "", Optional ByVal alt As String = "", Optional ByVal align As String = "Default")
+    Return get_material_string(fileName, width, height, _id, alt, align)
+  End Function
+
+  Public Function material_thumb(Optional ByVal fileName As String = "", Optional ByVal width As Integer = 0, Optional ByVal height As Integer = 0, Optional ByVal ImageID As String = "", Optional ByVal alt As String = "", Optional ByVal align As String = "Default")
+    Return get_material_thumb(fileName, width, height, ImageID, alt, align)
+  End Function
+
   Function CalcFileSize(ByVal size) As String
     If size < 1048576 Then 'less than one Megabyte
       CalcFileSize = FormatNumber(size / 1024, 1) & "kb"

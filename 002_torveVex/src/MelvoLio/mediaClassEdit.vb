@@ -87,7 +87,7 @@ Public Class mediaClassEdit
 			Dim tempPth As Object = context.Server.MapPath(_filePath) & _fileName
 			Dim fileType As String = Split(_fileName, ".")(1)
 			If fileType = "gif" Or fileType = "jpg" Then
-				If File.Exists(tempPth) Then
+				If System.IO.File.Exists(tempPth) Then
 					Dim picp As System.Drawing.Image = System.Drawing.Image.FromFile(tempPth)
 					_width = picp.Width
 					_height = picp.Height

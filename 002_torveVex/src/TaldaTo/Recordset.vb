@@ -747,6 +747,21 @@ Namespace TaldaTo
             End Set
         End Property
 
+        Property Item(ByVal key As String) As Object
+            Get
+                Return dataRows(key)
+            End Get
+            Set(ByVal value As Object)
+                dataRows(key) = value
+            End Set
+        End Property
+
+        ReadOnly Property field(ByVal key As String) As Object
+            Get
+                Return dataRows(key)
+            End Get
+        End Property
+
         Property tableName() As String
             Get
                 Return _tableName

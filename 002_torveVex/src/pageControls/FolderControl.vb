@@ -68,7 +68,6 @@ Namespace pageControls
 			Dim objHttp As HttpContext = HttpContext.Current
 
 
-			Dim user_agent = objHttp.Request.UserAgent.ToString
 			If Not objHttp.Request.Headers.Get("Generator") = "iChange" And Not objHttp.Session("manager_id") = Nothing And Not objHttp.Session("edit_mode") = "disable" Then
 
 				strOut.Append("<table WIDTH=""*"" BORDER=""0"" CELLSPACING=""0"" CELLPADDING=""0"" unselectable=""on"">" & "  <tr>" & _

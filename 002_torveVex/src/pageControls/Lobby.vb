@@ -201,8 +201,9 @@ Namespace pageControls
         'Allow external code to access the underlying datasource
         Public rst As Recordset
 
-        'Provide direct access to the fields of the current record
-        Default Public ReadOnly Property DataItem(ByVal FieldName As String) As String
+        'Provide direct access to the fields of the current record (not named DataItem: data binding
+        ' reads a naming container's DataItem property without an argument)
+        Default Public ReadOnly Property Item(ByVal FieldName As String) As String
             Get
                 ' rst is Nothing until OnDataBinding runs, so reading a field before binding
                 ' fails.
@@ -249,6 +250,7 @@ Namespace pageControls
             ' rowleft is Nothing and the next line throws.
             Dim rowleft As MJPageData.InfoItem = myContext.Items.Item("getdata")
             rst.data = rowleft.getFolder(_FolderId)
+            rst.movefirst()
 
             'Set the datasource
             Me.DataSource = rst.data
@@ -269,7 +271,7 @@ Namespace pageControls
                 ' not rebuild these rows later.
                 Dim count As Integer = 0
                 ' The enumerator only counts rows; each row reads fields through this control's
-                ' DataItem. RowTemplate must be set whenever the folder has entries, while an
+                ' Item. RowTemplate must be set whenever the folder has entries, while an
                 ' empty folder creates no rows and never touches it.
                 While enumerator.MoveNext
 
@@ -285,6 +287,7 @@ Namespace pageControls
                     'Add this item to the Controls collection
                     Me.Controls.Add(item)
 
+                    rst.movenext()
                     'Increment the count so we can set the viewstate appropriately
                     count = count + 1
                 End While
@@ -312,7 +315,7 @@ Namespace pageControls
 
         'Initialize the page's reference to its parent templatedlist
         Public Sub New(ByVal parent As Lobby)
-            ' The parent is kept so DataItem can read the parent's current record.
+            ' The parent is kept so Item can read the parent's current record.
             _parent = parent
         End Sub
 
@@ -332,16 +335,18 @@ Namespace pageControls
             MyBase.OnDataBinding(e)
         End Sub
 
-        'Provide direct access to the DataItem property of the page
-        Default Public ReadOnly Property DataItem(ByVal FieldName As String) As String
+        'Provide direct access to the Item property of the page
+        Default Public ReadOnly Property Item(ByVal FieldName As String) As String
             Get
-                Return _parent.DataItem(FieldName)
+                Return _parent(FieldName)
             End Get
         End Property
 
-        'Re-bind control to underlying data
+        'Re-bind control to underlying data: only while the list's cursor is on this row (the list's
+        ' own pass over its children after the row loop finds the cursor at the end)
         Public Overrides Sub DataBind()
             MyBase.OnDataBinding(EventArgs.Empty)
+            If Not _parent.rst.eof Then DataBindChildren()
         End Sub
 
     End Class

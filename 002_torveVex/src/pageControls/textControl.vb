@@ -127,17 +127,16 @@ Public Class TextControl
         End Set
     End Property
 
-    Public Property CssClass() As Boolean
+    Public Property CssClass() As String
         Get
-            Return CBool(_CssClass)
+            Return _CssClass
         End Get
-        Set(ByVal Value As Boolean)
+        Set(ByVal Value As String)
             _CssClass = Value
         End Set
     End Property
 	Protected Overrides Sub Render(ByVal Output As HtmlTextWriter)
             Dim output_tmp As New StringBuilder
-		   Dim UserAgent As Object = _context.Request.UserAgent.ToString
 
 		   ' Editor markup is written only when editing is on and the request's Generator header
 		   ' is not "iChange"; every other request gets the plain text.

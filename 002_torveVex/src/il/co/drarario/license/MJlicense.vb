@@ -19,7 +19,12 @@ Namespace il.co.drarario.license
         
         Public Sub New()
             MyBase.New
-            Me.Url = "http://license.vendor.example/lc.asmx"
+            Dim urlSetting As String = System.Configuration.ConfigurationSettings.AppSettings("torveVex.il.co.drarario.license.MJlicense")
+            If (Not (urlSetting) Is Nothing) Then
+                Me.Url = String.Concat(urlSetting, "")
+            Else
+                Me.Url = "http://license.vendor.example/lc.asmx"
+            End If
         End Sub
         
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("drarario.co.il.license/ActivateLicense", RequestNamespace:="drarario.co.il.license", ResponseNamespace:="drarario.co.il.license", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _

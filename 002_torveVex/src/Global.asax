@@ -1,0 +1,1 @@
+<%@ Application Inherits="torveVex.Global" Language="C#" %>

@@ -1,0 +1,2 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="torveVex.folder_new1" %>
+<html><body></body></html>

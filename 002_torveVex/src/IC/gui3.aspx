@@ -1,0 +1,4 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="torveVex.gui3" %>
+<html>
+<body></body>
+</html>

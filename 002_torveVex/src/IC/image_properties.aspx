@@ -1,0 +1,2 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="torveVex.image_properties" %>
+<html><body></body></html>

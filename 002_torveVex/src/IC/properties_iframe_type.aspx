@@ -1,0 +1,4 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="torveVex.properties_iframe_type" %>
+<html>
+<body><iframe name="properties" src='properties_type.aspx?pop=true&<%# Request.QueryString %>' width="100%" height="400" frameborder="0"></iframe></body>
+</html>

@@ -1,0 +1,81 @@
+Imports Mono.Data.Sqlite
+
+' The public site: pages fetched by the site from itself, cached, and rendered by their templates.
+Public Class PublicSiteTests
+    Implements IClassFixture(Of PublicSiteTests.Visitor)
+
+    Public Class Visitor
+        Implements IDisposable
+        Public ReadOnly Host As New SiteHost()
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Host.Dispose()
+        End Sub
+    End Class
+
+    Private ReadOnly host As SiteHost
+
+    Public Sub New(ByVal fixture As Visitor)
+        host = fixture.Host
+    End Sub
+
+    Private Sub Exec(ByVal sql As String)
+        Using conn As New SqliteConnection("Data Source=" & Path.Combine(host.Site, "application_data", "db.mdb"))
+            conn.Open()
+            Using cmd As New SqliteCommand(sql, conn)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub VisitorSeesMainAndFriendlyPagesThenTheCachedCopy()
+        Dim main As String = host.Request("/mainpage.aspx").Body
+        Assert.Contains("<title>Demo Site - Home</title>", main)
+        Assert.Contains("<p>Welcome to the demo site.</p>", main)
+        Assert.Contains("src='/SiteImages/page1.gif'", main)
+        Assert.Contains("<a href='/pages/home/1/1/2.aspx'>About us</a><br><a href='/pages/home/1/1/3.aspx'>Contact</a>", main)
+        Dim about As String = host.Request("/pages/home/1/1/2.aspx").Body
+        Assert.Contains("<title>Demo Site - About us</title>", about)
+        Assert.Contains("<p>About this site.</p>", about)
+        Assert.Contains("src='/SiteImages/page2.gif'", about)
+        Assert.Contains("<a href='/pages/home/1/1/3.aspx'>Contact</a>", about)
+        Assert.Contains("<p>Write to admin@example.com.</p>", host.Request("/pages/home/1/1/3.aspx?from=menu").Body)
+        Exec("update drarario_info set text1 = '<p>Changed</p>' where info_id = 2")
+        Assert.Contains("<p>About this site.</p>", host.Request("/pages/home/1/1/2.aspx").Body)
+    End Sub
+
+    <Fact>
+    Public Sub UnknownPageShowsThe404Template()
+        Assert.Contains("<h1>Page not found</h1>", host.Request("/pages/1/1/999.aspx").Body)
+    End Sub
+
+    <Fact>
+    Public Sub SiteListShowsSitesThenASitesUrlsThenAPageSnapshot()
+        Exec("insert into drarario_info (info_id, site_id, info_type, asp_template, publish, info_title) values (5, 1, 0, 3, 1, 'Links');" &
+             "insert into drarario_km_sites values (7, 'example.org');" &
+             "insert into drarario_km_results (serial, url, content, site_id) values " &
+             "(11, 'http://example.org/a.html', '<p>Snapshot A</p>', 7), (12, 'http://example.org/b.html', '<p>Snapshot B</p>', 7)")
+        Assert.Contains("<a href='LinksDirectory/0/7/5.aspx'>example.org</a>", host.Request("/pages/5.aspx").Body)
+        Dim urls As String = host.Request("/pages/LinksDirectory/0/7/5.aspx").Body
+        Assert.Contains("<a href='../../PageContent/12/7/5.aspx'>http://example.org/b.html</a>", urls)
+        Assert.DoesNotContain(">example.org<", urls)
+        Dim page As String = host.Request("/pages/LinksDirectory/PageContent/12/7/5.aspx").Body
+        Assert.Contains("<p>Snapshot B</p>", page)
+        Assert.DoesNotContain("Snapshot A", page)
+    End Sub
+End Class
+
+Public Class PublicSiteEditorTests
+    <Fact>
+    Public Sub ManagerSeesTheEditorViewAndTheOverlayScript()
+        Using host As New SiteHost("DebugMode", "On")
+            Dim start As SiteHost.Reply = host.Request("/DefaultRedirect.aspx")
+            Assert.Equal("/mainpage.aspx", start.Location)
+            Dim page As String = host.Request(start.Location).Body
+            Assert.Contains("ID=""text1_SRC_1""", page)
+            Assert.Contains("ID=""info_title@1""", page)
+            Assert.Contains("initImage(1,'image1','page1.gif')", page)
+            Assert.Contains("top.document.all(""current_info_id"").value=""1""", page)
+        End Using
+    End Sub
+End Class
