@@ -13,15 +13,6 @@ Public Class ftp
 
     Private moImpersonationContext As WindowsImpersonationContext
 
-    Declare Auto Function LogonUser Lib "advapi32.dll" (ByVal lpszUsername As [String], _
-    ByVal lpszDomain As [String], ByVal lpszPassword As [String], _
-    ByVal dwLogonType As Integer, ByVal dwLogonProvider As Integer, _
-    ByRef phToken As IntPtr) As Integer
-
-    Declare Auto Function DuplicateToken Lib "advapi32.dll" (ByVal ExistingTokenHandle As IntPtr, _
-    ByVal ImpersonationLevel As Integer, _
-    ByRef DuplicateTokenHandle As IntPtr) As Integer
-
 #Region " Web Form Designer Generated Code "
 
     'This call is required by the Web Form Designer.
@@ -174,13 +165,13 @@ Public Class ftp
 
         If fl <> "" Then
             progress_counter += download_percent
-            ftp2 = New MJftp("203.0.113.10", target_folder, "autoupdate", "<FTP_UPDATE_PASSWORD>", 21)
+            ftp2 = New MJftp(Application("ftpserver"), target_folder, Application("ftp_user"), Application("ftp_passowrd"), Application("ftpserverport"))
             cnt = Split(fl, "^")
             sourceFileDate = Date.Parse(cnt(1), New System.Globalization.CultureInfo("en-US", True), Globalization.DateTimeStyles.NoCurrentDateDefault)
             Dim pr
             pr = Split(cnt(0), "\", -1, CompareMethod.Text)
             filename = pr(UBound(pr))
-            target = Replace(cnt(0), filename, "", 1, -1, CompareMethod.Text)
+            target = Left(cnt(0), Len(cnt(0)) - Len(filename))
             target = Replace(target, "\", "/", 1, -1, CompareMethod.Binary)
             If target = "/" Then
                 target = ""
@@ -190,7 +181,7 @@ Public Class ftp
             End If
 
             If IO.File.Exists(Server.MapPath(Application("approot") & "/" & target) + "\" + filename) Then
-                targetFileDate = IO.File.GetCreationTime(Server.MapPath(Application("approot") & "/" & target) + "\" + filename)
+                targetFileDate = IO.File.GetLastWriteTime(Server.MapPath(Application("approot") & "/" & target) + "\" + filename)
             Else
                 targetFileDate = CDate("01/01/1900 00:00:00")
             End If

@@ -54,7 +54,7 @@ Public Class Authenticate
             End If
 
             Dim referrer As Uri = Request.UrlReferrer
-            If Not referrer Is Nothing AndAlso String.Compare(referrer.Host, Request.Url.Host, True) = 0 AndAlso (referrer.Scheme = Uri.UriSchemeHttp OrElse referrer.Scheme = Uri.UriSchemeHttps) Then
+            If Not referrer Is Nothing AndAlso String.Compare(referrer.Host, Request.Url.Host, True) = 0 AndAlso (referrer.Scheme = Uri.UriSchemeHttp OrElse referrer.Scheme = Uri.UriSchemeHttps) AndAlso referrer.AbsolutePath <> Request.Url.AbsolutePath Then
                 Response.Redirect(referrer.AbsoluteUri)
             Else
                 Response.Redirect("mainpage.aspx")

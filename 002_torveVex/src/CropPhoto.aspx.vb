@@ -41,7 +41,7 @@ Public Class cropPhoto
         top = arrProp(2)
         height = arrProp(1)
         left = arrProp(0)
-        OEpage.Crop(top, width, height, left)
+        OEpage.Crop(width, height, top, left)
         Response.Redirect("photo.aspx?material_id=" & Request("material_id"))
     End Sub
 

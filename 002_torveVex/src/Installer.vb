@@ -150,7 +150,7 @@ Imports ActiveDs
         Dim openAfterInstallProcess As New System.Diagnostics.Process
         openAfterInstallProcess.EnableRaisingEvents = False
         openAfterInstallProcess.StartInfo.FileName = "iexplore"
-        openAfterInstallProcess.StartInfo.Arguments = "http://localhost" & app_root & "/default.aspx"
+        openAfterInstallProcess.StartInfo.Arguments = "http://localhost" & IIf(port = "", "", ":" & port) & app_root & "/default.aspx"
         openAfterInstallProcess.Start()
         MyBase.Commit(stateSaver)
 
@@ -166,14 +166,14 @@ Imports ActiveDs
         Dim app_root As String = "/" & vDir
         webContext = HttpContext.Current
 
-        Dim FileName As String = Dir + "Web.config"
+        Dim FileName As String = Dir + "web.config"
         Dim theReader As System.IO.StreamReader = System.IO.File.OpenText(FileName)
         Dim str_Content As String = theReader.ReadToEnd
         theReader.Close()
 
         Dim theWriter As System.IO.StreamWriter = New System.IO.StreamWriter(FileName)
         str_Content = str_Content.Replace("<add key=""AppRoot"" value=""""/>", "<add key=""AppRoot"" value=""" + app_root + """/>")
-        str_Content = str_Content.Replace("/SiteImages", app_root + "/SiteImages")
+        str_Content = str_Content.Replace("""/SiteImages", """" + app_root + "/SiteImages")
         theWriter.Write(str_Content)
         theWriter.Close()
 

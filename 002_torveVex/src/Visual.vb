@@ -185,7 +185,7 @@ Public Class Photo
         EditPhoto.material_id = _material_id
 
         Dim mapFolder As String = Server.MapPath(Application("images_folder"))
-        Dim filePath As String = mapFolder & EditPhoto.fileName
+        Dim filePath As String = Server.MapPath(EditPhoto.TempFileName())
 
         If System.IO.File.Exists(filePath) Then
             Dim img As System.Drawing.Image = System.Drawing.Image.FromFile(filePath)
@@ -370,10 +370,6 @@ Public Class SavePhoto
         If Request("Copy") <> "true" Then
             editPhoto.Save()
         Else
-            'save as event will mark new version of photo
-            If Session("PhotoWorkStage") < 1 Then
-                Session("PhotoWorkStage") = 1
-            End If
             editPhoto.SaveAs()
         End If
         Response.Redirect("photo.aspx?material_id=" & editPhoto.material_id)

@@ -139,11 +139,11 @@ Imports System.ComponentModel
 				
 			Catch ex As System.Web.Services.Protocols.SoapException
 				
-				MsgBox(ex.Message)
+				Throw
 				
 			Catch ex As Exception
 				
-				MsgBox(ex.Message)
+				Throw
 				
 			End Try
 			
@@ -180,7 +180,11 @@ Imports System.ComponentModel
 			rs.addnew()
 			
 			rs("site_id") = 1
-			rs("owner_id") = Session("manager_id")
+			Dim owner As New System.Data.OleDb.OleDbCommand("select manager_id from drarario_manager where email=?", New System.Data.OleDb.OleDbConnection(Application("connectionString")))
+			owner.Parameters.Add(New System.Data.OleDb.OleDbParameter("?", email))
+			owner.Connection.Open()
+			rs("owner_id") = owner.ExecuteScalar()
+			owner.Connection.Close()
 			rs("file_name") = saveName
 			rs("folder_id") = folder_id
 			

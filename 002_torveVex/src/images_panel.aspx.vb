@@ -111,7 +111,7 @@ Public Class images_panel
 
                 sql = "select * from drarario_editor_materials where material_id=" & Val(material_id)
                 myRec = New TaldaTo.Recordset
-                myRec.open(sql)
+                myRec.open(sql, True)
                 If Not (myRec.eof) Then
                     If myRec("owner_id") = Session("manager_id") Then
                         myRec("folder_id") = folder_id

@@ -61,7 +61,7 @@ Public Class register
 			
 			rs.update("")
 			rs.close()
-			application("activeDomain") = "http://" & Request.ServerVariables("server_name").ToString
+			application("activeDomain") = "http://" & Request.Url.Authority
 			application("client_id") = client_id
 
 			Dim ideApp as New MJapp

@@ -2,8 +2,8 @@
 # Stand-in for the licence web service that il/co/drarario/license/MJlicense.vb calls: a SOAP 1.1
 # (document/literal, wrapped) server on 127.0.0.1 answering CheckLicense, ActivateLicense and
 # newClient, always refusing. Usage: python3 lc.py PORT (started by ./start).
-import socket, sys
-from http.server import BaseHTTPRequestHandler, HTTPServer
+import sys
+from http.server import BaseHTTPRequestHandler, ThreadingHTTPServer
 
 NS = "drarario.co.il.license"
 ANSWERS = {
@@ -32,11 +32,4 @@ class Handler(BaseHTTPRequestHandler):
         self.wfile.write(data)
 
 
-class Server(HTTPServer):
-    def server_bind(self):
-        # Several copies of the site (tests) may each start one on the same port; all answer alike.
-        self.socket.setsockopt(socket.SOL_SOCKET, socket.SO_REUSEPORT, 1)
-        super().server_bind()
-
-
-Server(("127.0.0.1", int(sys.argv[1])), Handler).serve_forever()
+ThreadingHTTPServer(("127.0.0.1", int(sys.argv[1])), Handler).serve_forever()

@@ -1,45 +1,42 @@
 Imports System.Net
 
 ' Manager access and the licence (issue 3), through served copies whose licence stand-in refuses every call.
-
-' An installed copy: an Installation_id lets the login page show; the licence check still refuses.
-Public Class InstalledSite
-    Inherits SiteHost
-    Public Sub New()
-        MyBase.New()
-        Scalar("insert into drarario_sys (need, systemvalue) values ('Installation_id', 'not-licensed')")
-    End Sub
-
-    ' A form post as a browser sends it from the page at referer.
-    Public Function PostFrom(ByVal referer As String, ByVal url As String, ByVal form As String) As String
-        Dim req As HttpWebRequest = CType(WebRequest.Create("http://127.0.0.1:" & Port & url), HttpWebRequest)
-        req.AllowAutoRedirect = False
-        req.CookieContainer = Cookies
-        req.Referer = referer
-        req.Method = "POST"
-        req.ContentType = "application/x-www-form-urlencoded"
-        Using stream = req.GetRequestStream(), writer As New StreamWriter(stream)
-            writer.Write(form)
-        End Using
-        Using resp = req.GetResponse()
-            Return resp.Headers("Location")
-        End Using
-    End Function
-End Class
-
-' A fresh copy with DebugMode On: each new session is manager 1's.
-Public Class DebugSite
-    Inherits SiteHost
-    Public Sub New()
-        MyBase.New("DebugMode", "On")
-    End Sub
-End Class
-
 Public Class AccessTests
-    Implements IClassFixture(Of InstalledSite)
-    Private ReadOnly host As InstalledSite
+    Implements IClassFixture(Of AccessTests.Installed)
 
-    Public Sub New(ByVal site As InstalledSite)
+    ' An installed copy: an Installation_id lets the login page show; the licence check still refuses.
+    Public Class Installed
+        Inherits SiteHost
+        Public Sub New()
+            MyBase.New()
+            Scalar("insert into drarario_sys (need, systemvalue) values ('Installation_id', 'not-licensed')")
+            IO.File.SetLastWriteTimeUtc(IO.Path.Combine(Site, "web.config"), DateTime.UtcNow)
+            For i As Integer = 1 To 300
+                If Request("/IC/default.aspx").Status = 200 Then Exit For
+                Threading.Thread.Sleep(100)
+            Next
+        End Sub
+
+        ' A form post as a browser sends it from the page at referer; gives the redirect's target.
+        Public Function PostFrom(ByVal referer As String, ByVal url As String, ByVal form As String) As String
+            Dim req As HttpWebRequest = CType(WebRequest.Create("http://127.0.0.1:" & Port & url), HttpWebRequest)
+            req.AllowAutoRedirect = False
+            req.CookieContainer = Cookies
+            req.Referer = referer
+            req.Method = "POST"
+            req.ContentType = "application/x-www-form-urlencoded"
+            Using writer As New StreamWriter(req.GetRequestStream())
+                writer.Write(form)
+            End Using
+            Using resp = req.GetResponse()
+                Return resp.Headers("Location")
+            End Using
+        End Function
+    End Class
+
+    Private ReadOnly host As Installed
+
+    Public Sub New(ByVal site As Installed)
         host = site
         host.Cookies = New CookieContainer
     End Sub
@@ -77,11 +74,20 @@ Public Class AccessTests
     End Sub
 End Class
 
-Public Class ManagerTests
-    Implements IClassFixture(Of DebugSite)
+Public Class AccessManagerTests
+    Implements IClassFixture(Of AccessManagerTests.Debug)
+
+    ' A fresh copy with DebugMode On: each new session is manager 1's.
+    Public Class Debug
+        Inherits SiteHost
+        Public Sub New()
+            MyBase.New("DebugMode", "On")
+        End Sub
+    End Class
+
     Private ReadOnly host As SiteHost
 
-    Public Sub New(ByVal site As DebugSite)
+    Public Sub New(ByVal site As Debug)
         host = site
         host.Cookies = New CookieContainer
     End Sub

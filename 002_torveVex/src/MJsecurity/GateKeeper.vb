@@ -70,7 +70,7 @@ Public Class GateKeeper
             If (insite And Context.Session("manager_id") = Nothing) Or (insite And Trim(Context.Session("site_id")) = Nothing) Or (insite And isManager = True) Then
                 Dim redirect_destination As String
                 If Not Context.Application("approot") = "" Then
-                    redirect_destination = "/" & Context.Application("appRoot") & "/IC/default.aspx"
+                    redirect_destination = Context.Application("appRoot") & "/IC/default.aspx"
                 Else
                     redirect_destination = "/IC/default.aspx"
                 End If
@@ -81,7 +81,7 @@ Public Class GateKeeper
 
 
 
-        Catch
+        Catch ex As Exception When Not TypeOf ex Is System.Threading.ThreadAbortException
             Context.Response.Write("security Problem")
 
         End Try
@@ -170,7 +170,7 @@ Public Class GateKeeper
                         Context.Response.Redirect("activate.aspx")
                     End If
 
-                Catch ex As Exception
+                Catch ex As Exception When Not TypeOf ex Is System.Threading.ThreadAbortException
 
                 End Try
                 Context.Session.Timeout = 99999

@@ -98,7 +98,7 @@ Namespace MelvoLio
 
             ' Must be set before getNode runs, since every expand image path includes it.
             direction = Context.Items("GuiDirection")
-            sb.Append("<table cellpadding=""0"" cellspacing=""0"" width=""100%""" & Context.Application("DIR") & "><tr> <td width=""15""><img src=""../../app_images/new_layout/clean_pixel.gif"" width=""15"" height=""1""></td>" & _
+            sb.Append("<table cellpadding=""0"" cellspacing=""0"" width=""100%"" " & Context.Items("DIR") & "><tr> <td width=""15""><img src=""../../app_images/new_layout/clean_pixel.gif"" width=""15"" height=""1""></td>" & _
                       "            <td><img style=""cursor: hand"" src=""../../app_images/root.gif"" border=""0"" onClick=""folder_select(0,0);""></td></tr>")
             ' Top level is parent_id 0 or null for the session's site, sorted by name. Child
             ' levels carry no site or order clause.

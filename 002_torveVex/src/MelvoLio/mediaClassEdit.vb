@@ -256,7 +256,7 @@ Public Class mediaClassEdit
 	''' Stage 0 points at the live file. Any higher stage points at a temporary copy under "/temp/",
 	''' for example "photo.jpg" at stage 2 gives _filePath &amp; "/temp/photo_2.jpg".
 	''' </summary>
-	Private Function TempFileName()
+	Friend Function TempFileName()
 		Dim context As HttpContext = HttpContext.Current
 		Dim arr As Object = _fileName.Split(".")
 		Dim strfn As Object = arr(0)
@@ -378,7 +378,7 @@ Public Class mediaClassEdit
 		Dim grphObj As Graphics
 		Dim newBitMap As New Bitmap(width, height, PixelFormat.Format24bppRgb)
 		grphObj = Graphics.FromImage(newBitMap)
-		grphObj.DrawImage(OrgImage, New Rectangle(0, 0, width, height), New Rectangle(top, left, width, height), GraphicsUnit.Pixel)
+		grphObj.DrawImage(OrgImage, New Rectangle(0, 0, width, height), New Rectangle(left, top, width, height), GraphicsUnit.Pixel)
 		OrgImage.Dispose()
 		grphObj.Dispose()
 
@@ -514,8 +514,14 @@ Public Class mediaClassEdit
 	End Function
 
 	Function applyFilter(ByVal FilterName As String)
+		Dim context As HttpContext = HttpContext.Current
 		Dim Filter As New Filter
+		' The filter saves over the file it is given: hand it a copy at the next stage.
+		Dim source As String = context.Server.MapPath(TempFileName())
+		context.Session("PhotoWorkStage") += 1
+		System.IO.File.Copy(source, context.Server.MapPath(TempFileName()), True)
 		Filter.apply(FilterName, TempFileName())
+		context.Session("PhotoWorkStage") -= 1
 	End Function
 
 	Function applyText(ByVal Text As String, ByVal left As Integer, ByVal top As Integer, ByVal fontSize As Single, ByVal fontName As String, ByVal fontColor As String, ByVal fontBGColor As String)

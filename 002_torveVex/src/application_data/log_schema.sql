@@ -1,8 +1,9 @@
 -- Statistics LOG database (SQLite): hit tables read by MJLOG and the chart pages, and the country list.
 BEGIN;
 
+-- AUTOINCREMENT: serials are never reused (as Access AutoNumber), so archived rows keep distinct serials.
 CREATE TABLE drarario_counterx (
-  serial INTEGER PRIMARY KEY, site_id INTEGER, session_id TEXT, ip_address TEXT,
+  serial INTEGER PRIMARY KEY AUTOINCREMENT, site_id INTEGER, session_id TEXT, ip_address TEXT,
   date_entered DATETIME DEFAULT CURRENT_TIMESTAMP, thehour INTEGER, theday INTEGER, themonth INTEGER,
   theyear INTEGER, week_id INTEGER, mailer INTEGER DEFAULT 0, file_name TEXT, info_id INTEGER,
   info_title TEXT, referer TEXT, Browser_version TEXT, ColorDepth TEXT, ScreenSize TEXT,

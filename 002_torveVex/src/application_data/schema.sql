@@ -99,7 +99,8 @@ INSERT INTO drarario_sys (need, systemvalue) VALUES
   ('Encoding', 'utf-8'),
   ('site_name', 'Demo Site'),
   ('site_url', 'http://127.0.0.1:8080'),
-  ('smtpserver', '127.0.0.1');
+  ('smtpserver', '127.0.0.1'),
+  ('ftpserver', '127.0.0.1'), ('ftp_user', 'autoupdate'), ('ftp_passowrd', 'autoupdate');
 
 -- Tag templates keyed by the last three characters of a file name (see MelvoLio/mediaClass.vb).
 INSERT INTO drarario_material_strings (object_name, object_string) VALUES

@@ -1,0 +1,2 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="torveVex.instable" %>
+<html><body></body></html>

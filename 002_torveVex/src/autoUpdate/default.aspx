@@ -1,0 +1,2 @@
+<%@ Page Language="C#" Inherits="autoUpdate.defaultaspx" %>
+<asp:Repeater id="BinList" runat="server" />

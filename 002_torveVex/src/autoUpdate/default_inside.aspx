@@ -1,0 +1,2 @@
+<%@ Page Language="C#" Inherits="autoUpdate.default_inside" %>
+<asp:Repeater id="BinList" runat="server" />

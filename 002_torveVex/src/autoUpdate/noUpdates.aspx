@@ -1,0 +1,5 @@
+<%@ Page Language="C#" %>
+<html>
+<head><title>Update wizard</title></head>
+<body>No updates are available.</body>
+</html>
