@@ -8,7 +8,7 @@ Public Class InstallerTests
         SiteHost.Run("cp", "-a " & Path.Combine(SiteHost.RepoRoot(), "002_torveVex/src") & " " & site)
         Dim opened As String = Path.Combine(site, "iexplore.log")
         Environment.SetEnvironmentVariable("IEXPLORE_LOG", opened)
-        Environment.SetEnvironmentVariable("PATH", Path.Combine(SiteHost.RepoRoot(), "stubs") & ":" & Environment.GetEnvironmentVariable("PATH"))
+        Environment.SetEnvironmentVariable("PATH", Path.Combine(SiteHost.RepoRoot(), "stubs/iexplore") & ":" & Environment.GetEnvironmentVariable("PATH"))
         Try
             For run As Integer = 1 To 2 ' installing again over the same folder
                 Dim setup As New torveVex.Installer()
