@@ -1,6 +1,5 @@
 Imports System.Net
 Imports System.Text.RegularExpressions
-Imports Mono.Data.Sqlite
 
 ' Mailing lists, recipients, CSV import and export, newsletters and the stats report mail, through one host
 ' and the SMTP server its start runs (messages kept in SITE/.run/mail/new).
@@ -47,18 +46,6 @@ Public Class MailHost
         Dim folder = Path.Combine(Host.Site, ".run/mail/new")
         If Directory.Exists(folder) Then Directory.Delete(folder, True)
         Directory.CreateDirectory(folder)
-    End Sub
-
-    Public Sub Execute(ByVal sql As String, ByVal ParamArray values() As Object)
-        Using conn As New SqliteConnection("Data Source=" & Path.Combine(Host.Site, "application_data/db.mdb"))
-            conn.Open()
-            Using cmd As New SqliteCommand(sql, conn)
-                For Each value In values
-                    cmd.Parameters.Add(New SqliteParameter With {.Value = value})
-                Next
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -154,7 +141,7 @@ Public Class MailTests
         Dim list = m.NewList("Attach")
         m.Import(list, "email", "att@example.com")
         IO.File.WriteAllText(Path.Combine(host.Site, "SiteImages/prices.txt"), "price list")
-        m.Execute("insert into drarario_mail_attachments (file_name, file_path, site_id) values (?, ?, 1)", "prices.txt", Path.Combine(host.Site, "SiteImages/prices.txt"))
+        SiteHost.Sql(Path.Combine(host.Site, "application_data/db.mdb"), "insert into drarario_mail_attachments (file_name, file_path, site_id) values (?, ?, 1)", "prices.txt", Path.Combine(host.Site, "SiteImages/prices.txt"))
         Dim id = host.Scalar("select max(attachment_id) from drarario_mail_attachments")
         m.Clear()
         m.Send(list, "See the prices, *email*", id.ToString())

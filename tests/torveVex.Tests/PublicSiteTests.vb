@@ -1,4 +1,3 @@
-Imports Mono.Data.Sqlite
 
 ' The public site: pages fetched by the site from itself, cached, and rendered by their templates.
 Public Class PublicSiteTests
@@ -18,15 +17,6 @@ Public Class PublicSiteTests
         host = fixture.Host
     End Sub
 
-    Private Sub Exec(ByVal sql As String)
-        Using conn As New SqliteConnection("Data Source=" & Path.Combine(host.Site, "application_data", "db.mdb"))
-            conn.Open()
-            Using cmd As New SqliteCommand(sql, conn)
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
-    End Sub
-
     <Fact>
     Public Sub VisitorSeesMainAndFriendlyPagesThenTheCachedCopy()
         Dim main As String = host.Request("/mainpage.aspx").Body
@@ -40,7 +30,7 @@ Public Class PublicSiteTests
         Assert.Contains("src='/SiteImages/page2.gif'", about)
         Assert.Contains("<a href='/pages/home/1/1/3.aspx'>Contact</a>", about)
         Assert.Contains("<p>Write to admin@example.com.</p>", host.Request("/pages/home/1/1/3.aspx?from=menu").Body)
-        Exec("update drarario_info set text1 = '<p>Changed</p>' where info_id = 2")
+        host.Scalar("update drarario_info set text1 = '<p>Changed</p>' where info_id = 2")
         Assert.Contains("<p>About this site.</p>", host.Request("/pages/home/1/1/2.aspx").Body)
     End Sub
 
@@ -51,7 +41,7 @@ Public Class PublicSiteTests
 
     <Fact>
     Public Sub SiteListShowsSitesThenASitesUrlsThenAPageSnapshot()
-        Exec("insert into drarario_info (info_id, site_id, info_type, asp_template, publish, info_title) values (5, 1, 0, 3, 1, 'Links');" &
+        host.Scalar("insert into drarario_info (info_id, site_id, info_type, asp_template, publish, info_title) values (5, 1, 0, 3, 1, 'Links');" &
              "insert into drarario_km_sites values (7, 'example.org');" &
              "insert into drarario_km_results (serial, url, content, site_id) values " &
              "(11, 'http://example.org/a.html', '<p>Snapshot A</p>', 7), (12, 'http://example.org/b.html', '<p>Snapshot B</p>', 7)")

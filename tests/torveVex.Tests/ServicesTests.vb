@@ -2,7 +2,6 @@ Imports System.Drawing
 Imports System.Net
 Imports System.Text
 Imports System.Xml
-Imports Mono.Data.Sqlite
 
 ' The SOAP services _Upload.asmx and getData.asmx, called as a SOAP 1.1 client calls them, with page snapshots on.
 Public Class ServicesTests
@@ -42,18 +41,9 @@ Public Class ServicesTests
         Return If(result Is Nothing, Nothing, result.InnerText)
     End Function
 
-    Private Sub Exec(ByVal sql As String)
-        Using conn As New SqliteConnection("Data Source=" & Path.Combine(host.Site, "application_data", "db.mdb"))
-            conn.Open()
-            Using cmd As New SqliteCommand(sql, conn)
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
-    End Sub
-
     <Fact>
     Public Sub FoldersTreeAndNewFolderAnswerTheFoldersAsXmlAndBothServicesGiveWsdl()
-        Exec("insert into drarario_materials_folders (folder_id, folder_name, parent_id, site_id) values (1, 'Photos', 0, 1), (2, 'Logos', 1, 1), (3, 'Misc', 0, 1)")
+        host.Scalar("insert into drarario_materials_folders (folder_id, folder_name, parent_id, site_id) values (1, 'Photos', 0, 1), (2, 'Logos', 1, 1), (3, 'Misc', 0, 1)")
         Dim tree As String = "<root><folder folder_id=""1"" name=""Photos""><folder folder_id=""2"" name=""Logos""></folder></folder><folder folder_id=""3"" name=""Misc""></folder></root>"
         Assert.Equal(tree, Soap("_Upload.asmx", "foldersTree", ""))
         Assert.Equal(tree, Soap("_Upload.asmx", "NewFolder", ""))

@@ -123,14 +123,22 @@ Public Class SiteHost
         Return Request(url, form.ToString().TrimEnd("&"c))
     End Function
 
-    ' Reads one value from the copy's main database, or from the log database when log is True.
-    Public Function Scalar(ByVal sql As String, Optional ByVal log As Boolean = False) As Object
-        Using conn As New SqliteConnection("Data Source=" & Path.Combine(Site, "application_data", If(log, "log.mde", "db.mdb")))
+    ' Runs one statement on a database file, with its values as parameters, and gives the first value back.
+    Public Shared Function Sql(ByVal file As String, ByVal text As String, ByVal ParamArray values() As Object) As Object
+        Using conn As New SqliteConnection("Data Source=" & file)
             conn.Open()
-            Using cmd As New SqliteCommand(sql, conn)
+            Using cmd As New SqliteCommand(text, conn)
+                For Each value As Object In values
+                    cmd.Parameters.Add(New SqliteParameter() With {.Value = value})
+                Next
                 Return cmd.ExecuteScalar()
             End Using
         End Using
+    End Function
+
+    ' Runs one statement on the copy's main database, or on the log database when log is True.
+    Public Function Scalar(ByVal text As String, Optional ByVal log As Boolean = False) As Object
+        Return Sql(Path.Combine(Site, "application_data", If(log, "log.mde", "db.mdb")), text)
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -1,6 +1,5 @@
 Imports System.Net
 Imports System.Text.RegularExpressions
-Imports Mono.Data.Sqlite
 
 ' Statistics. Visits are logged through the hit page, then dated into 4-6 March 2024 and given a country
 ' (the logger writes the time of the request and no country); two browsers the server's browscap knows.
@@ -30,24 +29,11 @@ Public Class StatsHost
             req.CookieContainer = session
             req.GetResponse().Close()
         Next
-        Exec(LogFile("log.mde"), "update drarario_counterx set date_entered=printf('2024-03-%02d 10:%02d:00', ?, serial), theday=?, themonth=3, theyear=2024, thehour=10, week_id=10, country_code=? where theyear<>2024", day, day, country)
+        SiteHost.Sql(LogFile("log.mde"), "update drarario_counterx set date_entered=printf('2024-03-%02d 10:%02d:00', ?, serial), theday=?, themonth=3, theyear=2024, thehour=10, week_id=10, country_code=? where theyear<>2024", day, day, country)
     End Sub
 
     Public Function LogFile(ByVal name As String) As String
         Return Path.Combine(Host.Site, "application_data", name)
-    End Function
-
-    ' Runs one statement on a log database file; returns the first value.
-    Public Shared Function Exec(ByVal file As String, ByVal sql As String, ByVal ParamArray values() As Object) As Object
-        Using conn As New SqliteConnection("Data Source=" & file)
-            conn.Open()
-            Using cmd As New SqliteCommand(sql, conn)
-                For Each value As Object In values
-                    cmd.Parameters.Add(New SqliteParameter() With {.Value = value})
-                Next
-                Return cmd.ExecuteScalar()
-            End Using
-        End Using
     End Function
 
     ' A new session working on a copy of the log database, chosen in the panel's list as a user would.
@@ -141,7 +127,7 @@ Public Class StatsTests
     Public Sub PanelSwitchesTheSessionToAnotherLogDatabase()
         Try
             f.SwitchToCopy("other.mde")
-            StatsHost.Exec(f.LogFile("other.mde"), "delete from drarario_counterx where theday=6")
+            SiteHost.Sql(f.LogFile("other.mde"), "delete from drarario_counterx where theday=6")
             Assert.Equal("13/4", Dashboard("month"))
         Finally
             host.Cookies = New CookieContainer
@@ -153,11 +139,11 @@ Public Class StatsTests
     Public Sub PurgeDeletesTheRowsBeforeTheDateAndCompacts()
         Try
             f.SwitchToCopy("purge.mde")
-            StatsHost.Exec(f.LogFile("purge.mde"), "insert into drarario_counterx (site_id, date_entered, referer) select 1, '2024-03-01 10:00:00', hex(zeroblob(400000))")
+            SiteHost.Sql(f.LogFile("purge.mde"), "insert into drarario_counterx (site_id, date_entered, referer) select 1, '2024-03-01 10:00:00', hex(zeroblob(400000))")
             Dim size = New IO.FileInfo(f.LogFile("purge.mde")).Length
             Assert.Equal(200, host.Request("/IC/site_stats/panel.aspx?mode=clear&older_date=2024-03-05").Status)
-            Assert.Equal(0L, StatsHost.Exec(f.LogFile("purge.mde"), "select count(*) from drarario_counterx where theday<=4 or theday is null"))
-            Assert.Equal(13L, StatsHost.Exec(f.LogFile("purge.mde"), "select count(*) from drarario_counterx"))
+            Assert.Equal(0L, SiteHost.Sql(f.LogFile("purge.mde"), "select count(*) from drarario_counterx where theday<=4 or theday is null"))
+            Assert.Equal(13L, SiteHost.Sql(f.LogFile("purge.mde"), "select count(*) from drarario_counterx"))
             Assert.True(New IO.FileInfo(f.LogFile("purge.mde")).Length < size - 400000)
         Finally
             host.Cookies = New CookieContainer
@@ -169,7 +155,7 @@ Public Class StatsTests
         Try
             f.SwitchToCopy("archive.mde")
             Assert.Equal(200, host.Request("/IC/site_stats/default2.aspx", "mode=clear&older_date=05/03/2024&site_id=1").Status)
-            Assert.Equal(13L, StatsHost.Exec(f.LogFile("archive.mde"), "select count(*) from drarario_counterx"))
+            Assert.Equal(13L, SiteHost.Sql(f.LogFile("archive.mde"), "select count(*) from drarario_counterx"))
             Assert.Equal("6/2", Figures(host.Request("/IC/site_stats/default2.aspx", "validate=1&reportDate=04/03/2024&date_format=day&Xtable_name=drarario_counterx_archive")))
             Assert.Contains("<td>http://site/home.aspx</td><td>3</td>", host.Request(Reports & "chart_pages.aspx?" & March & "drarario_counterx_archive").Body)
         Finally
