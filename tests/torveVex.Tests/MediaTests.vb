@@ -2,7 +2,6 @@ Imports System.Drawing
 Imports System.Net
 Imports System.Text
 Imports System.Text.RegularExpressions
-Imports Mono.Data.Sqlite
 
 ' The image bank, the photo editor and the colour palette, through the admin pages under /IC/.
 Public Class MediaTests
@@ -117,12 +116,7 @@ Public Class MediaTests
     Public Sub OnlyTheOwnersImagesAreMovedAndDeleted()
         Dim folder As Integer = NewFolder("Moves")
         UploadImages(folder, "m1.png", MakeImage(8, 8, Color.Red), "m2.png", MakeImage(8, 8, Color.Red), "m3.png", MakeImage(8, 8, Color.Red))
-        Using conn As New SqliteConnection("Data Source=" & Path.Combine(host.Site, "application_data", "db.mdb"))
-            conn.Open()
-            Using cmd As New SqliteCommand("insert into drarario_editor_materials (file_name, site_id, owner_id, folder_id) values ('m4.png', 1, 2, " & folder & ")", conn)
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
+        host.Scalar("insert into drarario_editor_materials (file_name, site_id, owner_id, folder_id) values ('m4.png', 1, 2, " & folder & ")")
         Dim m1 = LastId("drarario_editor_materials", "file_name='m1.png'"), m2 = LastId("drarario_editor_materials", "file_name='m2.png'")
         Dim m3 = LastId("drarario_editor_materials", "file_name='m3.png'"), m4 = LastId("drarario_editor_materials", "file_name='m4.png'")
         host.Request("/IC/images_panel.aspx?mode=move&folder_id=0&material_id=" & m1)

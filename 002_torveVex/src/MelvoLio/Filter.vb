@@ -27,8 +27,6 @@ Public Class Filter
                 Dim newImageAttributes As New Imaging.ImageAttributes
                 newImageAttributes.SetRemapTable(colormap)
                 myBitMap.MakeTransparent()
-                Dim destRectangle As New Rectangle(0, 0, myBitMap.Width, myBitMap.Height)
-                g.DrawImage(myBitMap, destRectangle) 'Draw the new image
             Case "Invert"
                 Dim y
                 Dim x
