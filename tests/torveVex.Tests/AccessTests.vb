@@ -75,19 +75,11 @@ Public Class AccessTests
 End Class
 
 Public Class AccessManagerTests
-    Implements IClassFixture(Of AccessManagerTests.Debug)
-
-    ' A fresh copy with DebugMode On: each new session is manager 1's.
-    Public Class Debug
-        Inherits SiteHost
-        Public Sub New()
-            MyBase.New("DebugMode", "On")
-        End Sub
-    End Class
+    Implements IClassFixture(Of ManagerHost)
 
     Private ReadOnly host As SiteHost
 
-    Public Sub New(ByVal site As Debug)
+    Public Sub New(ByVal site As ManagerHost)
         host = site
         host.Cookies = New CookieContainer
     End Sub

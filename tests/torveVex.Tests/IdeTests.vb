@@ -3,20 +3,12 @@ Imports System.Net
 ' The admin IDE behind the licence check (DebugMode On): shell and tree, page and folder
 ' properties, NoTemplate settings, site switch and recycle bin.
 Public Class IdeTests
-    Implements IClassFixture(Of IdeTests.Manager)
-
-    Public Class Manager
-        Implements IDisposable
-        Public ReadOnly Host As New SiteHost("DebugMode", "On")
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Host.Dispose()
-        End Sub
-    End Class
+    Implements IClassFixture(Of ManagerHost)
 
     Private ReadOnly host As SiteHost
 
-    Public Sub New(ByVal fixture As Manager)
-        host = fixture.Host
+    Public Sub New(ByVal fixture As ManagerHost)
+        host = fixture
         host.Request("/IC/main.aspx?site_id=1")
     End Sub
 

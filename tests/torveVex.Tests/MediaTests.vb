@@ -5,20 +5,12 @@ Imports System.Text.RegularExpressions
 
 ' The image bank, the photo editor and the colour palette, through the admin pages under /IC/.
 Public Class MediaTests
-    Implements IClassFixture(Of MediaTests.Fixture)
-
-    Public Class Fixture
-        Implements IDisposable
-        Public ReadOnly Site As New SiteHost("DebugMode", "On")
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Site.Dispose()
-        End Sub
-    End Class
+    Implements IClassFixture(Of ManagerHost)
 
     Private ReadOnly host As SiteHost
 
-    Public Sub New(ByVal fixture As Fixture)
-        host = fixture.Site
+    Public Sub New(ByVal fixture As ManagerHost)
+        host = fixture
     End Sub
 
     ' An image of one colour; a black square in the top right corner when corner is set.

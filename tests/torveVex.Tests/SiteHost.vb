@@ -5,6 +5,14 @@ Imports Mono.Data.Sqlite
 
 ' A copy of the site with its own settings and databases, served by the project's start command
 ' on a free port of 127.0.0.1, and a browser-like client for it (cookies kept, redirects not followed).
+' A fresh copy with DebugMode On, shared by the tests of one class: each new session is manager 1's.
+Public Class ManagerHost
+    Inherits SiteHost
+    Public Sub New()
+        MyBase.New("DebugMode", "On")
+    End Sub
+End Class
+
 Public Class SiteHost
     Implements IDisposable
 
