@@ -84,7 +84,7 @@ Public Class iChangeGlobal
         Dim path As String
         Dim approot As String = System.Configuration.ConfigurationSettings.AppSettings("AppRoot")
         Application("approot") = approot
-        path = Me.Server.MapPath("/" & approot)
+        path = Me.Server.MapPath(approot & "/")
         'Domain Auth.
         Application("activeDomain") = System.Configuration.ConfigurationSettings.AppSettings("activeDomain")
         ' SQL string

@@ -1,36 +1,46 @@
 Imports System.Configuration.Install
 
-' The installer's job, run as the installer tool runs it (parameters in the Context, Install then Commit) on a copy of the site folder.
+' The installer's job, run as the installer tool runs it (parameters in the Context, Install then Commit) on a copy of the site folder,
+' then the installed copy started as the README says.
 Public Class InstallerTests
-    <Fact>
-    Public Sub InstallSetsTheAppRootAndImagePathsOnceAndCommitOpensTheSite()
-        Dim site As String = Path.Combine(Path.GetTempPath(), "tvx-" & Guid.NewGuid().ToString("N").Substring(0, 8))
-        SiteHost.Run("cp", "-a " & Path.Combine(SiteHost.RepoRoot(), "002_torveVex/src") & " " & site)
-        Dim opened As String = Path.Combine(site, "iexplore.log")
-        Environment.SetEnvironmentVariable("IEXPLORE_LOG", opened)
-        Environment.SetEnvironmentVariable("PATH", Path.Combine(SiteHost.RepoRoot(), "stubs/iexplore") & ":" & Environment.GetEnvironmentVariable("PATH"))
-        Try
+    Private Class InstalledSite
+        Inherits SiteHost
+        Protected Overrides Sub Prepare()
+            Environment.SetEnvironmentVariable("IEXPLORE_LOG", Path.Combine(Site, "iexplore.log"))
+            Environment.SetEnvironmentVariable("PATH", Path.Combine(RepoRoot(), "stubs/iexplore") & ":" & Environment.GetEnvironmentVariable("PATH"))
             For run As Integer = 1 To 2 ' installing again over the same folder
                 Dim setup As New torveVex.Installer()
                 setup.Context = New InstallContext()
                 setup.Context.Parameters("VDIR") = "cms"
-                setup.Context.Parameters("PORT") = "8080"
-                setup.Context.Parameters("Dir") = site & "/"
+                setup.Context.Parameters("PORT") = Port.ToString()
+                setup.Context.Parameters("Dir") = Site & "/"
                 Dim state As New Hashtable
                 setup.Install(state)
                 setup.Commit(state)
             Next
-            Dim config As String = File.ReadAllText(Path.Combine(site, "web.config"))
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub InstallSetsTheAppRootAndImagePathsOnceAndTheOpenedAddressShowsTheMainPage()
+        Using host As New InstalledSite()
+            Dim config As String = File.ReadAllText(Path.Combine(host.Site, "web.config"))
             Assert.Contains("<add key=""AppRoot"" value=""/cms""/>", config)
             Assert.Contains("<add key=""images_folder"" value=""/cms/SiteImages/""/>", config)
             Assert.Contains("<add key=""temp_folder"" value=""/cms/SiteImages/temp/""/>", config)
+            Dim opened As String = Path.Combine(host.Site, "iexplore.log")
             For i As Integer = 1 To 100
                 If File.Exists(opened) AndAlso File.ReadAllLines(opened).Length = 2 Then Exit For
                 Threading.Thread.Sleep(100)
             Next
-            Assert.Equal("http://localhost:8080/cms/default.aspx", File.ReadAllLines(opened)(1))
-        Finally
-            Directory.Delete(site, True)
-        End Try
+            Dim address As String = File.ReadAllLines(opened)(1)
+            Assert.Equal("http://localhost:" & host.Port & "/cms/default.aspx", address)
+            Dim start As SiteHost.Reply = host.Request(address)
+            Assert.Equal("/cms/mainpage.aspx", start.Location)
+            Dim main As String = host.Request(start.Location).Body
+            Assert.Contains("<title>Demo Site - Home</title>", main)
+            Assert.Contains("src='/cms/SiteImages/page1.gif'", main)
+            Assert.Equal("image/gif", host.Request("/cms/SiteImages/page1.gif").ContentType)
+        End Using
     End Sub
 End Class

@@ -59,7 +59,7 @@ Public Class PublicSiteEditorTests
     <Fact>
     Public Sub ManagerSeesTheEditorViewAndTheOverlayScript()
         Using host As New SiteHost("DebugMode", "On")
-            Dim start As SiteHost.Reply = host.Request("/DefaultRedirect.aspx")
+            Dim start As SiteHost.Reply = host.Request("/default.aspx")
             Assert.Equal("/mainpage.aspx", start.Location)
             Dim page As String = host.Request(start.Location).Body
             Assert.Contains("ID=""text1_SRC_1""", page)

@@ -44,17 +44,23 @@ Public Class SiteHost
             config = Regex.Replace(config, "(key=""" & settings(i) & """ value="")[^""]*", "${1}" & settings(i + 1))
         Next
         File.WriteAllText(Path.Combine(Site, "web.config"), config)
+        Prepare()
+        Dim appRoot As String = Regex.Match(File.ReadAllText(Path.Combine(Site, "web.config")), "key=""AppRoot"" value=""([^""]*)""").Groups(1).Value
         Dim info As New ProcessStartInfo("bash", Path.Combine(Root, "start") & " " & Site)
         info.UseShellExecute = False
         _server = Process.Start(info)
         For i As Integer = 1 To 600
             Try
-                If Request("/app_images/login.gif").Status <> 502 Then Exit For
+                If Request(appRoot & "/app_images/login.gif").Status <> 502 Then Exit For
             Catch
             End Try
             Threading.Thread.Sleep(100)
         Next
         Cookies = New CookieContainer
+    End Sub
+
+    ' Runs on the copy, its settings written, before it is started.
+    Protected Overridable Sub Prepare()
     End Sub
 
     Private Shared Function FreePort() As Integer
