@@ -20,9 +20,10 @@ Public Class MailHost
     End Function
 
     ' Writes a newsletter through content.aspx, then sends it as send1's Send button does: send_frame and its
-    ' send2 frame, following send2's batch redirects to the end. Returns the last send2 page.
-    Public Function Send(ByVal list_id As Long, ByVal body As String, Optional ByVal attachments As String = "") As String
-        Dim saved = Host.Request("/IC/content.aspx", "validate=1&list_id=" & list_id & "&subject=News+for+*email*&email_address=news%40example.com&html=0&page_url=&content_base=&content=" & WebUtility.UrlEncode(body))
+    ' send2 frame, following send2's batch redirects to the end. Returns the last send2 page. With page_url, the
+    ' newsletter is that page of the site as HTML.
+    Public Function Send(ByVal list_id As Long, ByVal body As String, Optional ByVal attachments As String = "", Optional ByVal page_url As String = "") As String
+        Dim saved = Host.Request("/IC/content.aspx", "validate=1&list_id=" & list_id & "&subject=News+for+*email*&email_address=news%40example.com&html=" & If(page_url = "", "0", "1&page_url=http://127.0.0.1:" & Host.Port & page_url) & "&content_base=&content=" & WebUtility.UrlEncode(body))
         Dim send1 = Host.Request("/IC/" & saved.Location.Substring(saved.Location.LastIndexOf("/") + 1))
         Dim go = Regex.Match(send1.Body, "go\('(\d+)', '(\d+)'\)")
         Dim frame = Host.Request("/IC/send_frame.aspx?list_id=" & go.Groups(1).Value & "&email_id=" & go.Groups(2).Value & "&attachments=" & attachments).Body
@@ -134,6 +135,20 @@ Public Class MailTests
         Assert.Equal(1L, host.Scalar("select complete from drarario_mail_log where list_id=" & list))
         Assert.Equal(55L, host.Scalar("select action_count from drarario_mail_log where list_id=" & list))
         Assert.Equal("Hello *email*, number *subscription_id* of list *list_id*", host.Scalar("select content from drarario_mail_log where list_id=" & list))
+    End Sub
+
+    <Fact>
+    Public Sub HtmlNewsletterOfAPageReachesEveryRecipient()
+        Dim list = m.NewList("Page")
+        m.Import(list, "email", "p1@example.com", "p2@example.com", "p3@example.com")
+        m.Clear()
+        m.Send(list, "", page_url:="/pages/2.aspx")
+        Dim title = Regex.Match(host.Request("/pages/2.aspx").Body, "<title>.+</title>").Value
+        Assert.NotEqual("", title)
+        Dim mails = m.Messages()
+        Assert.Equal({"p1@example.com", "p2@example.com", "p3@example.com"}, mails.Select(Function(x) Regex.Match(x, "X-RcptTo: (\S+)").Groups(1).Value).OrderBy(Function(x) x))
+        Assert.All(mails, Sub(x) Assert.Contains("Content-Type: text/html", x))
+        Assert.All(mails, Sub(x) Assert.Contains(title, x))
     End Sub
 
     <Fact>
