@@ -124,6 +124,20 @@ Public Class StatsTests
     End Sub
 
     <Fact>
+    Public Sub YearFeedListsEveryMonthWithRows()
+        Try
+            f.SwitchToCopy("year.mde")
+            SiteHost.Sql(f.LogFile("year.mde"), "update drarario_counterx set themonth=case theday when 4 then 2 when 6 then 12 else 3 end")
+            Dim dashboard = host.Request("/IC/site_stats/default2.aspx", "validate=1&reportDate=15/12/2024&date_format=year&Xtable_name=drarario_counterx").Body
+            Dim chart = host.Request(Reports & "chart.aspx?" & Regex.Match(dashboard, "var q = '([^']*)'").Groups(1).Value).Body
+            Dim feed = host.Request(Reports & WebUtility.UrlDecode(Regex.Match(chart, "dataURL=([^""]*)").Groups(1).Value)).Body
+            Assert.Equal("2:6 3:7 12:6", String.Join(" ", From m As Match In Regex.Matches(feed, "name='(\d+)'\s+value='(\d+)'") Select m.Groups(1).Value & ":" & m.Groups(2).Value))
+        Finally
+            host.Cookies = New CookieContainer
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub PanelSwitchesTheSessionToAnotherLogDatabase()
         Try
             f.SwitchToCopy("other.mde")
@@ -141,7 +155,7 @@ Public Class StatsTests
             f.SwitchToCopy("purge.mde")
             SiteHost.Sql(f.LogFile("purge.mde"), "insert into drarario_counterx (site_id, date_entered, referer) select 1, '2024-03-01 10:00:00', hex(zeroblob(400000))")
             Dim size = New IO.FileInfo(f.LogFile("purge.mde")).Length
-            Assert.Equal(200, host.Request("/IC/site_stats/panel.aspx?mode=clear&older_date=2024-03-05").Status)
+            Assert.Equal(200, host.Request("/IC/site_stats/panel.aspx?mode=clear&older_date=05/03/2024").Status)
             Assert.Equal(0L, SiteHost.Sql(f.LogFile("purge.mde"), "select count(*) from drarario_counterx where theday<=4 or theday is null"))
             Assert.Equal(13L, SiteHost.Sql(f.LogFile("purge.mde"), "select count(*) from drarario_counterx"))
             Assert.True(New IO.FileInfo(f.LogFile("purge.mde")).Length < size - 400000)

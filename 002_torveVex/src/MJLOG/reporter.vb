@@ -23,6 +23,7 @@ Public Class reporter
         If Not IsDate(older_date) Then
             Throw New ArgumentException("older_date is not a valid date.", "older_date")
         End If
+        older_date = Format(CDate(older_date), "yyyy-MM-dd")
         strsql2 = "delete  from drarario_counterx  where site_id=" & _context.Session("site_id") & " and date_entered<#" & older_date & "#"
         rs2 = New TaldaTo.Recordset
         rs2.connectionString = _context.Session("connectionStringLOG")
