@@ -14,10 +14,10 @@ Namespace DB
             Dim conn As New OleDbConnection(c.Application("connectionStringLOG"))
             conn.Open()
             Try
-                Dim command As New OleDbCommand("insert into drarario_counterx (site_id, session_id, ip_address, date_entered, thehour, theday, themonth, theyear, week_id, mailer, file_name, info_id, info_title, referer, Browser_version, ScreenSize, ColorDepth) values (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)", conn)
+                Dim command As New OleDbCommand("insert into drarario_counterx (site_id, session_id, ip_address, date_entered, thehour, theday, themonth, theyear, week_id, mailer, file_name, info_id, info_title, referer, Browser_version, ScreenSize, ColorDepth, country_code) values (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)", conn)
                 For Each value As Object In New Object() {Val(site_id & ""), c.Session.SessionID, c.Request.UserHostAddress, d, d.Hour, d.Day, d.Month, d.Year, _
                         DatePart(DateInterval.WeekOfYear, d, Microsoft.VisualBasic.FirstDayOfWeek.System, FirstWeekOfYear.Jan1), Val(mailer & ""), file_name & "", Val(info_id & ""), _
-                        info_title & "", referer & "", c.Request.Browser.Browser & " " & c.Request.Browser.Version, ScreenSize & "", ColorDepth & ""}
+                        info_title & "", referer & "", c.Request.Browser.Browser & " " & c.Request.Browser.Version, ScreenSize & "", ColorDepth & "", c.Session("country_code") & ""}
                     command.Parameters.Add(New OleDbParameter("?", value))
                 Next
                 command.ExecuteNonQuery()
