@@ -194,6 +194,7 @@ Public Class iChangeGlobal
         Session("language_id") = 1
         Session("site_id") = Application("site_id")
         Session("connectionStringLOG") = Application("connectionStringLOG")
+        Session("InterfaceEncoding") = Application("Encoding")
         ' Fires when the session is started
         Session("AuthenticatedPages") = New Hashtable
         Try

@@ -21,13 +21,16 @@
 <table><%# report.DisplayReportList(requestedReports) %></table>
 <p>Archive the rows up to <input name="older_date" /><input type="hidden" name="site_id" value="<%# Session["site_id"] %>" />
 <input type="submit" name="mode" value="clear" /></p>
-<table>
+<div id="report"><table>
 <tr><td>Visits</td><td><%# report.number_of_visits %></td><td>per hour</td><td><%# report.number_of_visits_per_hour_avg %></td></tr>
 <tr><td>Unique users</td><td><%# report.uniqe_users %></td><td>per hour</td><td><%# report.uniqe_users_per_hour %></td></tr>
 <tr><td>Pages</td><td><%# report.number_of_pages %></td><td>per hour</td><td><%# report.number_of_pages_per_hour_avg %></td></tr>
 <tr><td>Pages per visit</td><td><%# report.number_of_pages_per_visit %></td><td>Pages per user</td><td><%# report.pages_per_user %></td></tr>
 </table>
-<table><%# report.renderReports(requestedReports) %></table>
+<table><%# report.renderReports(requestedReports) %></table></div>
+</form>
+<form method="post" onsubmit="this.action = '../send_mail.aspx?email=' + encodeURIComponent(this.email.value) + '&amp;date_format=<%# HttpUtility.UrlEncode(date_format + "") %>'; this.bodystr.value = document.getElementById('report').innerHTML;">
+<p>Mail this report to <input name="email" /><input type="hidden" name="bodystr" /><input type="hidden" name="validate" value="1" /> <input type="submit" value="Mail" /></p>
 </form>
 </body>
 </html>
