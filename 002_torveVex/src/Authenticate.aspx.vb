@@ -57,7 +57,7 @@ Public Class Authenticate
             If Not referrer Is Nothing AndAlso String.Compare(referrer.Host, Request.Url.Host, True) = 0 AndAlso (referrer.Scheme = Uri.UriSchemeHttp OrElse referrer.Scheme = Uri.UriSchemeHttps) AndAlso referrer.AbsolutePath <> Request.Url.AbsolutePath Then
                 Response.Redirect(referrer.AbsoluteUri)
             Else
-                Response.Redirect("mainpage.aspx")
+                Response.Redirect(Application("FolderSeperator") & "/" & info_id & ".aspx")
             End If
         Else
             passwordTable.Visible = True

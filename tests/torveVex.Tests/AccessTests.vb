@@ -69,8 +69,8 @@ Public Class AccessTests
         Assert.Contains("name=""userPassword""", host.Request(url, "userPassword=wrong").Body)
         Dim page As String = "http://127.0.0.1:" & host.Port & "/pages/1/2.aspx"
         Assert.Equal(page, host.PostFrom(page, url, "userPassword=secret"))
-        ' Posted from its own form, the right password goes on to the main page, not back to the form.
-        Assert.EndsWith("/mainpage.aspx", host.PostFrom("http://127.0.0.1:" & host.Port & url, url, "userPassword=secret"))
+        ' Posted from its own form, the right password goes on to the page, not back to the form.
+        Assert.EndsWith("/pages/2.aspx", host.PostFrom("http://127.0.0.1:" & host.Port & url, url, "userPassword=secret"))
     End Sub
 End Class
 

@@ -35,6 +35,19 @@ Public Class PublicSiteTests
     End Sub
 
     <Fact>
+    Public Sub PageWithAPasswordAsksEachVisitorUntilGiven()
+        host.Scalar("insert into drarario_info (info_id, site_id, info_type, asp_template, publish, info_title, text1, page_password) values (6, 1, 0, 1, 1, 'Members', '<p>Members only</p>', 'pw')")
+        host.Cookies = New Net.CookieContainer
+        Const url As String = "/pages/6.aspx", ask As String = "/Authenticate.aspx?info_id=6"
+        Assert.EndsWith(ask, host.Request(url).Location)
+        Assert.Contains("name=""userPassword""", host.Request(ask, "userPassword=wrong").Body)
+        Assert.EndsWith(url, host.Request(ask, "userPassword=pw").Location)
+        Assert.Contains("<p>Members only</p>", host.Request(url).Body)
+        host.Cookies = New Net.CookieContainer
+        Assert.EndsWith(ask, host.Request(url).Location)
+    End Sub
+
+    <Fact>
     Public Sub UnknownPageShowsThe404Template()
         Assert.Contains("<h1>Page not found</h1>", host.Request("/pages/1/1/999.aspx").Body)
     End Sub

@@ -134,6 +134,11 @@ End Function
                 getPage = False
                 Exit Function
             End If
+            ' A page with a password is served by its template in the visitor's own request and never cached.
+            If New MJPageData.drarario_info(Val(info_id)).fields("page_password") <> "" Then
+                c.RewritePath(c.Application("approot") & "/" & c.Application("TplFolder") & "/" & template_name)
+                Exit Function
+            End If
             Dim objRequest As HttpWebRequest
             Dim objWebResp As WebResponse
             Dim reader As StreamReader
