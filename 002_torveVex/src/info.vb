@@ -11,6 +11,7 @@ Public Class info
             Response.Redirect(Application("approot") & "/Authenticate.aspx?info_id=" & data.info("info_id"))
         End If
         Context.Items("getdata") = data
+        Context.Items("site_language_id") = data.info("language_id")
         data.Bind(Me)
         DataBind()
     End Sub

@@ -82,6 +82,18 @@ Public Class IdeTests
     End Sub
 
     <Fact>
+    Public Sub MenuLinksANewTopFolderAndTheTitleSurvivesASave()
+        host.PostBack("/IC/properties_type.aspx", "validate", "1", "info_type", "", "info_type_name", "News", "folder_name", "news", "sort", "",
+            "keywords", "", "parent_id", "0", "asp_template", "1", "LanguageList", "1", "image1", "", "image2", "", "image3", "")
+        Dim folder As Object = host.Scalar("select info_type from drarario_info_type where info_type_name = 'News'")
+        Dim id As Object = host.Scalar("select info_id from drarario_info where default_page = 1 and info_type = " & folder)
+        PageForm("/IC/properties.aspx?info_id=" & id, id, folder, "info_title", "Latest news", "default_page", "on")
+        Dim link As String = "/pages/news/1/" & folder & "/" & id & ".aspx"
+        Assert.Contains("<a href='" & link & "'>Latest news</a>", Visit("/mainpage.aspx"))
+        Assert.Contains("<title>Demo Site - Latest news</title>", Visit(link))
+    End Sub
+
+    <Fact>
     Public Sub NoTemplateSavesThePageSettingsOfAnyLanguage()
         host.Scalar("insert into drarario_info (info_id, site_id, language_id, info_type, asp_template, publish, info_title, image1) values (60, 1, 2, 1, 2, 1, 'Shalom', 'he.gif')")
         Dim form As String = host.Request("/pages/2/1/60.aspx").Body

@@ -48,21 +48,28 @@ Public Class PublicSiteTests
     End Sub
 
     <Fact>
+    Public Sub SiteMapPageLinksTheFoldersAndTheirPages()
+        Dim map As String = host.Request("/pages/home/1/1/5.aspx").Body
+        Assert.Contains("<a href=""/pages/1/1/1.aspx"">Home</a>", map)
+        Assert.Contains("<a href=""/pages/1/1/3.aspx"">Contact</a>", map)
+    End Sub
+
+    <Fact>
     Public Sub UnknownPageShowsThe404Template()
         Assert.Contains("<h1>Page not found</h1>", host.Request("/pages/1/1/999.aspx").Body)
     End Sub
 
     <Fact>
     Public Sub SiteListShowsSitesThenASitesUrlsThenAPageSnapshot()
-        host.Scalar("insert into drarario_info (info_id, site_id, info_type, asp_template, publish, info_title) values (5, 1, 0, 3, 1, 'Links');" &
+        host.Scalar("insert into drarario_info (info_id, site_id, info_type, asp_template, publish, info_title) values (8, 1, 0, 3, 1, 'Links');" &
              "insert into drarario_km_sites values (7, 'example.org');" &
              "insert into drarario_km_results (serial, url, content, site_id) values " &
              "(11, 'http://example.org/a.html', '<p>Snapshot A</p>', 7), (12, 'http://example.org/b.html', '<p>Snapshot B</p>', 7)")
-        Assert.Contains("<a href='LinksDirectory/0/7/5.aspx'>example.org</a>", host.Request("/pages/5.aspx").Body)
-        Dim urls As String = host.Request("/pages/LinksDirectory/0/7/5.aspx").Body
-        Assert.Contains("<a href='../../PageContent/12/7/5.aspx'>http://example.org/b.html</a>", urls)
+        Assert.Contains("<a href='LinksDirectory/0/7/8.aspx'>example.org</a>", host.Request("/pages/8.aspx").Body)
+        Dim urls As String = host.Request("/pages/LinksDirectory/0/7/8.aspx").Body
+        Assert.Contains("<a href='../../PageContent/12/7/8.aspx'>http://example.org/b.html</a>", urls)
         Assert.DoesNotContain(">example.org<", urls)
-        Dim page As String = host.Request("/pages/LinksDirectory/PageContent/12/7/5.aspx").Body
+        Dim page As String = host.Request("/pages/LinksDirectory/PageContent/12/7/8.aspx").Body
         Assert.Contains("<p>Snapshot B</p>", page)
         Assert.DoesNotContain("Snapshot A", page)
     End Sub

@@ -59,7 +59,7 @@ Namespace MJPageData
 			End If
 			strOut1.Append("<table width=""100%"" cellpadding=""0"" cellspacing=""0""><tr>" & _
 						"           <td width=""10"" class=""lineBG"" colspan=""2""><img id=""EXPbtn_#info_type#"" src=""" & _
-						objHttp.Application("approot") & "/images/" & direction & "/#IMG#.gif"" #functionSTR# border=""0"">" & _
+						objHttp.Application("approot") & "/app_images/" & direction & "/#IMG#.gif"" #functionSTR# border=""0"">" & _
 						vbTab & vbTab & vbTab & " </td>  <td width=""100%"">")
 
 			strOut1.Append("<SPAN style=""cursor: hand;"" class=""#Xclass#"" ID=""Fitem_#counter#"" NAME=""Fitem_#counter#"">" & _
@@ -96,7 +96,7 @@ Namespace MJPageData
 			While Not rsPages.eof
 				If rsPages("default_page") = 0 Then
 					strOut1.Append("<tr>  <td width=""10"" class=""lineBG"" colspan=""2""><img id=""INFObtn_" & rsPages("info_id") & """ src=""" & _
-			objHttp.Application("approot") & "/images/" & direction & "/infoIcon" & rsPages("publish") & ".gif""  border=""0"">")
+			objHttp.Application("approot") & "/app_images/" & direction & "/infoIcon" & rsPages("publish") & ".gif""  border=""0"">")
 					strOut1.Append(" </td>  <td width=""100%"">")
 
 					strLink = "/" & objHttp.Application("FolderSeperator") & "/" & rsPages("language_id") & "/" & rsPages("info_type") & "/" & rsPages("info_id") & ".aspx"
@@ -128,6 +128,7 @@ Namespace MJPageData
 
 		Public Function GetFolderTree() As String
 			Dim objHttp As HttpContext = HttpContext.Current
+			direction = objHttp.Items("GuiDirection")
 			Dim top As Integer = 0
 			Dim rs As New torveVex.TaldaTo.Recordset()
 			rs.close()

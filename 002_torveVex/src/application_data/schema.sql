@@ -121,7 +121,7 @@ INSERT INTO drarario_manager (manager_id, email, password2, ip_address, group_id
 INSERT INTO drarario_languages (language_id, language_name) VALUES (1, 'English'), (2, 'Hebrew');
 
 INSERT INTO drarario_asp_templates (template_id, file_name) VALUES
-  (1, 'main.aspx'), (2, 'NoTemplate.aspx'), (3, 'SiteList.aspx');
+  (1, 'main.aspx'), (2, 'NoTemplate.aspx'), (3, 'SiteList.aspx'), (4, 'SiteMap.aspx');
 
 -- info_type is numbered per site; site 2 starts at 101 to keep clear of site 1's numbers.
 INSERT INTO drarario_info_type (type_id, info_type, parent_id, info_type_name, folder_name, keywords, sort, site_id, language_id, asp_template, branch_id, level) VALUES
@@ -132,7 +132,8 @@ INSERT INTO drarario_info (info_id, site_id, language_id, info_type, sort, asp_t
   (1, 1, 1, 1, 1, 1, 1, 1, 1, 1, 'Home', '2024-01-01 00:00:00', '<p>Welcome to the demo site.</p>'),
   (2, 1, 1, 1, 2, 1, 0, 1, 0, 1, 'About us', '2024-01-01 00:00:00', '<p>About this site.</p>'),
   (3, 1, 1, 1, 3, 1, 0, 1, 0, 1, 'Contact', '2024-01-01 00:00:00', '<p>Write to admin@example.com.</p>'),
-  (4, 2, 1, 101, 1, 1, 1, 1, 1, 1, 'Home', '2024-01-01 00:00:00', '<p>Welcome to the second site.</p>');
+  (4, 2, 1, 101, 1, 1, 1, 1, 1, 1, 'Home', '2024-01-01 00:00:00', '<p>Welcome to the second site.</p>'),
+  (5, 1, 1, 1, 4, 4, 0, 1, 0, 1, 'Site map', '2024-01-01 00:00:00', '');
 -- Each public page of site 1 shows its own picture (SiteImages/pageN.gif).
 UPDATE drarario_info SET image1 = 'page' || info_id || '.gif' WHERE info_id IN (1, 2, 3);
 
