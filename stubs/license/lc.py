@@ -1,7 +1,8 @@
 #!/usr/bin/env python3
 # Stand-in for the licence web service that il/co/drarario/license/MJlicense.vb calls: a SOAP 1.1
 # (document/literal, wrapped) server on 127.0.0.1 answering CheckLicense, ActivateLicense and
-# newClient, always refusing. Usage: python3 lc.py PORT (started by ./start).
+# newClient, always refusing (newClient with an empty answer: no client id).
+# Usage: python3 lc.py PORT (started by ./start).
 import sys
 from http.server import BaseHTTPRequestHandler, ThreadingHTTPServer
 
@@ -9,7 +10,7 @@ NS = "drarario.co.il.license"
 ANSWERS = {
     "CheckLicense": "<CheckLicenseResult>false</CheckLicenseResult><msg>Licence refused</msg>",
     "ActivateLicense": "<ActivateLicenseResult>Activation refused</ActivateLicenseResult>",
-    "newClient": "<newClientResult>Registration refused</newClientResult>",
+    "newClient": "<newClientResult></newClientResult>",
 }
 
 

@@ -90,7 +90,7 @@ Public Class AccessManagerTests
         Assert.EndsWith("/IC/start_trial.aspx", reply.Location)
         Assert.Equal(200, host.Request(reply.Location).Status)
         Assert.Equal(New torveVex.MJsecurity.GateKeeper().encriptMe("pw1"), host.Scalar("select password2 from drarario_manager where email='new@example.com'"))
-        Assert.Equal("Registration refused", host.Scalar("select systemvalue from drarario_sys where need='client_id'"))
+        Assert.Equal("", host.Scalar("select systemvalue from drarario_sys where need='client_id'"))
     End Sub
 
     <Fact>
