@@ -30,7 +30,7 @@ Namespace MJPageData
 				info_type = pageREcords("info_type")
 				info_type_name = pageREcords("info_type_name")
 				site_sort = pageREcords("sort")
-				strLink = "/" & objHttp.Application("FolderSeperator") & "/" & pageREcords("language_id") & "/" & pageREcords("info_type") & "/" & pageREcords("info_id") & ".aspx"
+				strLink = objHttp.Application("approot") & "/" & objHttp.Application("FolderSeperator") & "/" & pageREcords("language_id") & "/" & pageREcords("info_type") & "/" & pageREcords("info_id") & ".aspx"
 			End If
 			pageREcords.close()
 
@@ -99,7 +99,7 @@ Namespace MJPageData
 			objHttp.Application("approot") & "/app_images/" & direction & "/infoIcon" & rsPages("publish") & ".gif""  border=""0"">")
 					strOut1.Append(" </td>  <td width=""100%"">")
 
-					strLink = "/" & objHttp.Application("FolderSeperator") & "/" & rsPages("language_id") & "/" & rsPages("info_type") & "/" & rsPages("info_id") & ".aspx"
+					strLink = objHttp.Application("approot") & "/" & objHttp.Application("FolderSeperator") & "/" & rsPages("language_id") & "/" & rsPages("info_type") & "/" & rsPages("info_id") & ".aspx"
 					strCursor = "selectPage('" & strLink & "' ," & rsPages("info_id") & "," & counter & ");  "
 					strOut1.Append(" <SPAN style=""cursor: hand;""  class=""" & strClass & """ ID=""Mitem_" & counter & """  NAME=""Mitem_" & counter & """><a href=""" & strLink & """>" & rsPages("info_title") & "</a></SPAN>")
 					strOut1.Append("</td></tr>")
