@@ -12,7 +12,7 @@
 <tr><td>Title</td><td colspan="3"><input type="text" name="info_title" size="40" value='<%# Server.HtmlEncode(info["info_title"] + "") %>' /></td></tr>
 <tr><td>Date</td><td colspan="3"><input type="text" name="info_date" value='<%# info["info_date"] %>' /></td></tr>
 <tr><td>Sort</td><td colspan="3"><input type="text" name="sort" size="3" value='<%# info["sort"] %>' /></td></tr>
-<tr><td>Link</td><td colspan="3"><input type="text" name="info_link" size="40" value='<%# Server.HtmlEncode(info["info_link"] + "") %>' /></td></tr>
+<tr><td>Link</td><td colspan="3"><input type="text" name="info_link" size="40" value='<%# Server.HtmlEncode(info["info_link"] + "") %>' /> <input type="button" value="::" onclick="getLink('info_link');" /></td></tr>
 <tr><td>Password</td><td colspan="3"><input type="text" name="password" value='<%# Server.HtmlEncode(info["page_password"] + "") %>' /></td></tr>
 <tr><td>Keywords</td><td colspan="3"><input type="text" name="keywords" size="40" value='<%# Server.HtmlEncode(info["page_keywords"] + "") %>' /></td></tr>
 <tr><td>Publish</td><td colspan="3"><asp:DropDownList ID="publish" runat="server" /></td></tr>
