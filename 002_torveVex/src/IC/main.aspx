@@ -21,7 +21,7 @@ if(e&&e.value==id)f(p);else{if(!n)F('props').location=IC+'properties_iframe.aspx
 function handle_list(n,id){var s=F('work').document.getElementById(n+'@'+id);if(!s||s.contentEditable!='true')return;s.contentEditable='false';var t=s.innerHTML.replace(/^ /,'');
 withProperties(id,function(p){var e=p.document.getElementsByName(n+'_SRC_'+id)[0]||p.document.getElementsByName(n)[0];if(e)e.value=t;});}
 function init(id,n){F('props').location=IC+'properties_iframe.aspx?info_id='+id+'&controlname='+n;}
-function initImage(id,n,src){withProperties(id,function(p){p.setTimeout("getFromImageBank('"+n+"')",0);});}
+function initImage(id,n,src){withProperties(id,function(p){setTimeout(function(){p.getFromImageBank(n);},0);});}
 function initFolder(id,t,n){F('props').location=IC+'properties_iframe_type.aspx?info_type='+t;}
 </script>
 </head>
