@@ -39,6 +39,7 @@ Public Class IdeTests
         Dim main As SiteHost.Reply = host.Request("/IC/main.aspx")
         Assert.Contains("<option selected=""selected"" value=""1"">Demo Site</option>", main.Body)
         Assert.Contains("src='content_frame_ltr.aspx'", main.Body)
+        Assert.Contains("charset=utf-8", main.ContentType)
         For Each page As String In {"Title1", "menuIC", "menu_iframe", "content_frame_ltr", "all_items", "menu_array", "main_frame", "welcome", "gui2", "recycle", "site_map_S"}
             Dim reply As SiteHost.Reply = host.Request("/IC/" & page & ".aspx")
             Assert.True(reply.Status = 200 AndAlso Not reply.Body.Contains("Error"), page & ": " & reply.Body)
@@ -89,7 +90,9 @@ Public Class IdeTests
         Dim id As Object = host.Scalar("select info_id from drarario_info where default_page = 1 and info_type = " & folder)
         PageForm("/IC/properties.aspx?info_id=" & id, id, folder, "info_title", "Latest news", "default_page", "on")
         Dim link As String = "/pages/news/1/" & folder & "/" & id & ".aspx"
-        Assert.Contains("<a href='" & link & "'>Latest news</a>", Visit("/mainpage.aspx"))
+        Dim home As String = Visit("/mainpage.aspx")
+        Assert.Contains("<a href='" & link & "'>Latest news</a>", home)
+        Assert.DoesNotContain("/pages/home/1/101/4.aspx", home)
         Assert.Contains("<title>Demo Site - Latest news</title>", Visit(link))
     End Sub
 

@@ -128,7 +128,7 @@ Namespace MJPageData
 		End Property
 
 		''' <summary>
-		''' Lists top-level folders whose default page is published and shown in the menu. Xlink
+		''' Lists the session site's top-level folders whose default page is published and shown in the menu. Xlink
 		''' example: approot "/s", FolderSeperator "f", folder "news", language 1, type 3, id 42
 		''' gives "/s/f/news/1/3/42.aspx".
 		''' </summary>
@@ -140,6 +140,7 @@ Namespace MJPageData
 			sql = "select " & updatePaths & ", drarario_info.language_id, folder_name, drarario_info.info_type,type_id, info_title, info_id from drarario_info INNER JOIN drarario_info_type ON drarario_info_type.info_type=drarario_info.info_type "
 			sql &= " WHERE drarario_info_type.parent_id= 0 and publish=1 and default_page=1"
 			sql &= " and drarario_info.menu_view=1 "
+			sql &= " and drarario_info.site_id=" & _context.Session("site_id")
 			sql &= " order by drarario_info_type.sort"
 
 			Dim rs As New TaldaTo.Recordset
