@@ -123,15 +123,21 @@ Public Class StatsTests
         End Using
     End Sub
 
+    ' The trend chart's feed, as the dashboard's chart frame asks for it: "name:value" a bar.
+    Private Function TrendFeed(ByVal reportDate As String, ByVal format As String) As String
+        Dim dashboard = host.Request("/IC/site_stats/default2.aspx", "validate=1&reportDate=" & reportDate & "&date_format=" & format & "&Xtable_name=drarario_counterx").Body
+        Dim chart = host.Request(Reports & "chart.aspx?" & Regex.Match(dashboard, "var q = '([^']*)'").Groups(1).Value).Body
+        Dim feed = host.Request(Reports & WebUtility.UrlDecode(Regex.Match(chart, "dataURL=([^""]*)").Groups(1).Value)).Body
+        Return String.Join(" ", From m As Match In Regex.Matches(feed, "name='([\d/]+)'\s+value='(\d+)'") Select m.Groups(1).Value & ":" & m.Groups(2).Value)
+    End Function
+
     <Fact>
-    Public Sub YearFeedListsEveryMonthWithRows()
+    Public Sub YearAndWeekFeedsListEveryMonthWithRows()
         Try
             f.SwitchToCopy("year.mde")
             SiteHost.Sql(f.LogFile("year.mde"), "update drarario_counterx set themonth=case theday when 4 then 2 when 6 then 12 else 3 end")
-            Dim dashboard = host.Request("/IC/site_stats/default2.aspx", "validate=1&reportDate=15/12/2024&date_format=year&Xtable_name=drarario_counterx").Body
-            Dim chart = host.Request(Reports & "chart.aspx?" & Regex.Match(dashboard, "var q = '([^']*)'").Groups(1).Value).Body
-            Dim feed = host.Request(Reports & WebUtility.UrlDecode(Regex.Match(chart, "dataURL=([^""]*)").Groups(1).Value)).Body
-            Assert.Equal("2:6 3:7 12:6", String.Join(" ", From m As Match In Regex.Matches(feed, "name='(\d+)'\s+value='(\d+)'") Select m.Groups(1).Value & ":" & m.Groups(2).Value))
+            Assert.Equal("2:6 3:7 12:6", TrendFeed("15/12/2024", "year"))
+            Assert.Equal("4/2:6 5/3:7 6/12:6", TrendFeed("05/03/2024", "week"))
         Finally
             host.Cookies = New CookieContainer
         End Try

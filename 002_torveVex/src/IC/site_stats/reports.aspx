@@ -1,7 +1,7 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="torveVex.reports" %>
 <html>
 <head><title>Reports</title>
-<script type="text/javascript">var q = 'reportDate=<%# theyear %>-<%# themonth %>-<%# theday %>&date_format=<%# HttpUtility.UrlEncode(date_format + "") %>&theyear=<%# theyear %>&themonth=<%# "year".Equals(date_format) ? 0 : themonth %>&theday=<%# theday %>&week_id=<%# week_id %>&xtable_name=<%# HttpUtility.UrlEncode(report.Xtable_name + "") %>' + ('<%# HttpUtility.UrlEncode(mailer) %>' == '1' ? '&mailer=1' : ''),
+<script type="text/javascript">var q = 'reportDate=<%# theyear %>-<%# themonth %>-<%# theday %>&date_format=<%# HttpUtility.UrlEncode(date_format + "") %>&theyear=<%# theyear %>&themonth=<%# "year".Equals(date_format) || "week".Equals(date_format) ? 0 : themonth %>&theday=<%# theday %>&week_id=<%# week_id %>&xtable_name=<%# HttpUtility.UrlEncode(report.Xtable_name + "") %>' + ('<%# HttpUtility.UrlEncode(mailer) %>' == '1' ? '&mailer=1' : ''),
   f = '&filter_mode=<%# HttpUtility.UrlEncode(filter_mode) %>&thefilter=<%# HttpUtility.UrlEncode(theFilter) %>';</script>
 <script type="text/javascript" src="stats.js"></script>
 </head>
