@@ -67,8 +67,13 @@ Public Class StatsTests
         Return Regex.Match(page.Body, "Pages</td><td>(\d*)").Groups(1).Value & "/" & Regex.Match(page.Body, "Visits</td><td>(\d*)").Groups(1).Value
     End Function
 
+    ' The dashboard's answer to its date form.
+    Private Function DashboardPage(ByVal reportDate As String, ByVal format As String) As SiteHost.Reply
+        Return host.Request("/IC/site_stats/default2.aspx", "validate=1&reportDate=" & reportDate & "&date_format=" & format & "&Xtable_name=drarario_counterx")
+    End Function
+
     Private Function Dashboard(ByVal format As String) As String
-        Return Figures(host.Request("/IC/site_stats/default2.aspx", "validate=1&reportDate=05/03/2024&date_format=" & format & "&Xtable_name=drarario_counterx"))
+        Return Figures(DashboardPage("05/03/2024", format))
     End Function
 
     <Fact>
@@ -125,7 +130,7 @@ Public Class StatsTests
 
     ' The trend chart's feed, as the dashboard's chart frame asks for it: "name:value" a bar.
     Private Function TrendFeed(ByVal reportDate As String, ByVal format As String) As String
-        Dim dashboard = host.Request("/IC/site_stats/default2.aspx", "validate=1&reportDate=" & reportDate & "&date_format=" & format & "&Xtable_name=drarario_counterx").Body
+        Dim dashboard = DashboardPage(reportDate, format).Body
         Dim chart = host.Request(Reports & "chart.aspx?" & Regex.Match(dashboard, "var q = '([^']*)'").Groups(1).Value).Body
         Dim feed = host.Request(Reports & WebUtility.UrlDecode(Regex.Match(chart, "dataURL=([^""]*)").Groups(1).Value)).Body
         Return String.Join(" ", From m As Match In Regex.Matches(feed, "name='([\d/]+)'\s+value='(\d+)'") Select m.Groups(1).Value & ":" & m.Groups(2).Value)
