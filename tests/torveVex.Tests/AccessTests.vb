@@ -7,14 +7,9 @@ Public Class AccessTests
     ' An installed copy: an Installation_id lets the login page show; the licence check still refuses.
     Public Class Installed
         Inherits SiteHost
-        Public Sub New()
-            MyBase.New()
-            Scalar("insert into drarario_sys (need, systemvalue) values ('Installation_id', 'not-licensed')")
-            IO.File.SetLastWriteTimeUtc(IO.Path.Combine(Site, "web.config"), DateTime.UtcNow)
-            For i As Integer = 1 To 300
-                If Request("/IC/default.aspx").Status = 200 Then Exit For
-                Threading.Thread.Sleep(100)
-            Next
+        ' Seeded with the database, before the site starts: no restart to wait for.
+        Protected Overrides Sub Prepare()
+            File.AppendAllText(Path.Combine(Site, "application_data", "schema.sql"), "INSERT INTO drarario_sys (need, systemvalue) VALUES ('Installation_id', 'not-licensed');" & vbLf)
         End Sub
 
         ' A form post as a browser sends it from the page at referer; gives the redirect's target.
