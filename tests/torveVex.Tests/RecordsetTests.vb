@@ -45,7 +45,8 @@ Public Class RecordsetTests
     Public Sub AddNewInsertsTheRowAndGivesItsKeyBack()
         Dim rs As New Recordset
         rs.connectionString = _conn
-        rs.open("select * from drarario_upload_folders where folder_id=0", True)
+        rs.open("select * from drarario_upload_folders where folder_id=0", True, True)
+        Assert.Equal("System.String", rs.FieldInformation("folder_name").DataType)
         rs.addnew()
         rs("folder_name") = "new"
         rs("parent_id") = 3
@@ -55,6 +56,11 @@ Public Class RecordsetTests
         Dim id As String = rs.returnValue
         Assert.Equal("6", id)
         Assert.Equal("new", Result("select folder_name from drarario_upload_folders where folder_id=" & id))
+        rs.addnew()
+        rs("folder_name") = "no parent"
+        rs("parent_id") = DBNull.Value
+        rs.update()
+        Assert.Equal("0", Result("select parent_id from drarario_upload_folders where folder_name='no parent'"))
     End Sub
 
     <Fact>
@@ -72,13 +78,19 @@ Public Class RecordsetTests
     End Sub
 
     <Fact>
-    Public Sub DeleteRemovesTheRowsOfItsSelect()
+    Public Sub DeleteRemovesTheCurrentRowOfItsSelect()
         Dim rs As New Recordset
         rs.connectionString = _conn
         rs.open("select * from drarario_upload_folders where folder_id=3")
         rs.delete()
         Assert.Equal("4", Result("select count(*) from drarario_upload_folders"))
         Assert.Equal("0", Result("select count(*) from drarario_upload_folders where folder_id=3"))
+        rs = New Recordset
+        rs.connectionString = _conn
+        rs.open("select * from drarario_upload_folders where site_id=7 order by folder_id")
+        rs.movenext()
+        rs.delete()
+        Assert.Equal("1,4,5", Result("select group_concat(folder_id) from drarario_upload_folders"))
     End Sub
 
     <Fact>
@@ -86,6 +98,9 @@ Public Class RecordsetTests
         Execute("update drarario_upload_folders set folder_name='x' & 'y' where folder_id=1")
         Assert.Equal("xy", Result("select top 1 folder_name from drarario_upload_folders where site_id=7 order by folder_id"))
         Assert.Equal("5", Result("select max(folder_id) from drarario_upload_folders"))
+        Dim other As New Recordset
+        other.connectionString = _conn.Replace(".mdb", "-other.mdb")
+        Assert.Equal("5", other.getResult("select count(*) from drarario_upload_folders", _conn))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -96,7 +96,7 @@ Namespace TaldaTo
 
             'Return a DataReader
             Try
-                Return command.ExecuteReader
+                Return command.ExecuteReader(CommandBehavior.CloseConnection)
             Catch ex As Exception
                 _context.Response.Write("An Error Occured in SQL query: " & ex.ToString & "<BR>")
                 _context.Response.Write("SQL: " & _commandText & "<BR>")
@@ -201,7 +201,7 @@ Namespace TaldaTo
                             Dim PropWF As New itemData(row(0).ToString)
                             For Each column As DataColumn In SchemaRows.Columns
                                 If column.ColumnName = "ColumnSize" Then PropWF.length = row(column).ToString()
-                                If column.ColumnName = "DataType" Then PropWF.DataType = column.DataType.ToString
+                                If column.ColumnName = "DataType" Then PropWF.DataType = row(column).ToString()
                             Next
                             Try
                                 _TableInformation.Add(PropWF.key.ToString, PropWF)
@@ -372,11 +372,11 @@ Namespace TaldaTo
                     i = 0 'used to know when to exit *important
                     While enum_.MoveNext()
                         If Not IsDBNull(_DR(enum_.Key).value) Then
-                            Fields.Append(enum_.Key)
-                            i = i + 1
-                            If i < _DR.Count Then
+                            If i > 0 Then
                                 Fields.Append(", ")
                             End If
+                            Fields.Append(enum_.Key)
+                            i = i + 1
                         End If
                     End While
                 Catch ex As Exception
@@ -395,15 +395,15 @@ Namespace TaldaTo
 
                 While enum_.MoveNext()
                     If Not IsDBNull(_DR(enum_.Key).value) Then
+                        If i > 0 Then
+                            Fields.Append(", ")
+                        End If
                         If DBType() <> "ACCESS" Then
                             Fields.Append("?")
                         Else
                             Fields.Append("@" & enum_.Key)
                         End If
                         i = i + 1
-                        If i < _DR.Count Then
-                            Fields.Append(", ")
-                        End If
                     End If
                 End While
 
@@ -579,7 +579,9 @@ Namespace TaldaTo
                 TableStr = Mid(_commandText, CInt(StartPosNo), (EndPosNo - StartPosNo))
             End If
 
-            _Where = " " & TableStr
+            Dim keyValue As Object = Me.dataRows(_PrimaryKey)
+            If keyValue Is Nothing Then keyValue = DBNull.Value
+            _Where = " WHERE " & _PrimaryKey & "=?"
             TableStr = _commandText
             StartPosNo = InStr(1, _commandText, "from", CompareMethod.Text)
             StartPosNo = StartPosNo + 5
@@ -608,6 +610,7 @@ Namespace TaldaTo
             End Try
 
             command2 = New OleDbCommand(Sql, connection)
+            command2.Parameters.Add(New OleDbParameter(_PrimaryKey, keyValue))
             command2.ExecuteNonQuery()
             connection.Close()
         End Function
@@ -856,9 +859,9 @@ Namespace TaldaTo
         Function getResult(ByVal commandtext As String, Optional ByVal connectionString As String = Nothing) As String
 
             Dim result As String = ""
-            If _connectionString = Nothing Then
+            If connectionString = Nothing AndAlso _connectionString = Nothing Then
                 connectionString = _context.Application("connectionString")
-            Else
+            ElseIf connectionString = Nothing Then
                 connectionString = _connectionString
             End If
             Me._commandText = commandtext
