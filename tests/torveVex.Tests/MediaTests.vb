@@ -187,6 +187,51 @@ Public Class MediaTests
     End Sub
 
     <Fact>
+    Public Sub SharpenAndBlurWorkFromTheUnchangedPixels()
+        Dim stripe As Byte()
+        Using b As New Bitmap(20, 20), g As Graphics = Graphics.FromImage(b), s As New MemoryStream
+            g.Clear(Color.FromArgb(128, 128, 128))
+            g.FillRectangle(Brushes.Black, 10, 0, 1, 20)
+            b.Save(s, Imaging.ImageFormat.Png)
+            stripe = s.ToArray()
+        End Using
+        UploadImages(NewFolder("Sharpen"), "stripe.png", stripe)
+        Dim q As String = "?material_id=" & LastId("drarario_editor_materials", "file_name='stripe.png'")
+        host.Request("/IC/photoShop.aspx" & q)
+        host.Request("/IC/FilterPhoto.aspx" & q & "&FilterName=Sharpen")
+        host.Request("/IC/FilterPhoto.aspx" & q & "&FilterName=Blur")
+        Using sharp = Img("temp/stripe_1.png"), blur = Img("temp/stripe_2.png")
+            Assert.Equal("128 255 0 255 128 128", String.Join(" ", Enumerable.Range(8, 6).Select(Function(x) sharp.GetPixel(x, 10).R)))
+            Assert.Equal("153 179 102 179 153 128", String.Join(" ", Enumerable.Range(8, 6).Select(Function(x) blur.GetPixel(x, 10).R)))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub NameWithSeveralDotsIsPreviewedAndLabelled()
+        UploadImages(NewFolder("Dots"), "my.trip.png", MakeImage(60, 30, Color.White))
+        Dim q As String = "?material_id=" & LastId("drarario_editor_materials", "file_name='my.trip.png'")
+        Assert.Contains("src='/SiteImages/my.trip.png' width='60' height='30'", host.Request("/IC/IMGpreview.aspx" & q).Body)
+        host.Request("/IC/photoShop.aspx" & q)
+        Dim font As String = Regex.Match(host.Request("/IC/PhotoActions.aspx").Body, "fontName""[^>]*>\s*<option[^>]*value=""([^""]*)""").Groups(1).Value
+        host.Request("/IC/applyText.aspx" & q & "&ORGSTR=" & Uri.EscapeDataString("I" & vbCrLf & "I") & "&top=0px&left=0px&XFontSize=8&XfontColor=FFFFFF&XfontBGColor=FF0000&XfontName=" & Uri.EscapeDataString(font))
+        ' the text's box is as wide as its longest line
+        Using b = Img("temp/my.trip_1.png")
+            Assert.Equal(0, b.GetPixel(3, 20).G)
+            Assert.Equal(255, b.GetPixel(15, 20).G)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FileRecordKeepsItsTextFields()
+        Dim f As New torveVex.MelvoLio.Mfile
+        f.file_name = "report.pdf"
+        f.file_title = "Report"
+        f.date_entered = "2024-05-01 10:00:00"
+        f.password = "secret"
+        Assert.Equal("report.pdf Report 2024-05-01 10:00:00 secret", f.file_name & " " & f.file_title & " " & f.date_entered & " " & f.password)
+    End Sub
+
+    <Fact>
     Public Sub UneditedPhotoIsSavedAsACopy()
         Dim folder As Integer = NewFolder("Copies")
         UploadImages(folder, "copyme.png", MakeImage(12, 12, Color.Red))

@@ -68,6 +68,8 @@ Public Class Filter
                 Dim y0
                 Dim x0
                 Dim value = 10
+                ' Each pixel is worked out from the picture as it was, not from pixels already changed.
+                Dim orgMap As New Bitmap(myBitMap)
 
                 tR = 0
                 tG = 0
@@ -78,46 +80,46 @@ Public Class Filter
                 ' untouched, and images under 6 pixels high or wide are not changed.
                 For y0 = 3 To myBitMap.Height - 3
                     For x0 = 3 To myBitMap.Width - 3
-                        tR = tR + -1 * myBitMap.GetPixel(x0 - 1, y0 - 1).R
-                        tR = tR + -2 * myBitMap.GetPixel(x0, y0 - 1).R
-                        tR = tR + -1 * myBitMap.GetPixel(x0 + 1, y0 - 1).R
-                        tR = tR + -2 * myBitMap.GetPixel(x0 - 1, y0).R
+                        tR = tR + -1 * orgMap.GetPixel(x0 - 1, y0 - 1).R
+                        tR = tR + -2 * orgMap.GetPixel(x0, y0 - 1).R
+                        tR = tR + -1 * orgMap.GetPixel(x0 + 1, y0 - 1).R
+                        tR = tR + -2 * orgMap.GetPixel(x0 - 1, y0).R
                         ' The weights sum to 4 (16 - 4*1 - 4*2), so dividing by 4 leaves flat
                         ' areas unchanged: all 100s give (1600 - 1200) / 4 = 100. Edges overshoot,
                         ' hence the clamp to 0-255.
-                        tR = tR + 16 * myBitMap.GetPixel(x0, y0).R
-                        tR = tR + -2 * myBitMap.GetPixel(x0 + 1, y0).R
-                        tR = tR + -1 * myBitMap.GetPixel(x0 - 1, y0 + 1).R
-                        tR = tR + -2 * myBitMap.GetPixel(x0, y0 + 1).R
-                        tR = tR + -1 * myBitMap.GetPixel(x0 + 1, y0 + 1).R
+                        tR = tR + 16 * orgMap.GetPixel(x0, y0).R
+                        tR = tR + -2 * orgMap.GetPixel(x0 + 1, y0).R
+                        tR = tR + -1 * orgMap.GetPixel(x0 - 1, y0 + 1).R
+                        tR = tR + -2 * orgMap.GetPixel(x0, y0 + 1).R
+                        tR = tR + -1 * orgMap.GetPixel(x0 + 1, y0 + 1).R
                         tR = tR / 4
                         If (tR > 255) Then tR = 255
                         If (tR < 0) Then tR = 0
 
 
-                        tG = tG + -1 * myBitMap.GetPixel(x0 - 1, y0 - 1).G
-                        tG = tG + -2 * myBitMap.GetPixel(x0, y0 - 1).G
-                        tG = tG + -1 * myBitMap.GetPixel(x0 + 1, y0 - 1).G
-                        tG = tG + -2 * myBitMap.GetPixel(x0 - 1, y0).G
-                        tG = tG + 16 * myBitMap.GetPixel(x0, y0).G
-                        tG = tG + -2 * myBitMap.GetPixel(x0 + 1, y0).G
-                        tG = tG + -1 * myBitMap.GetPixel(x0 - 1, y0 + 1).G
-                        tG = tG + -2 * myBitMap.GetPixel(x0, y0 + 1).G
-                        tG = tG + -1 * myBitMap.GetPixel(x0 + 1, y0 + 1).G
+                        tG = tG + -1 * orgMap.GetPixel(x0 - 1, y0 - 1).G
+                        tG = tG + -2 * orgMap.GetPixel(x0, y0 - 1).G
+                        tG = tG + -1 * orgMap.GetPixel(x0 + 1, y0 - 1).G
+                        tG = tG + -2 * orgMap.GetPixel(x0 - 1, y0).G
+                        tG = tG + 16 * orgMap.GetPixel(x0, y0).G
+                        tG = tG + -2 * orgMap.GetPixel(x0 + 1, y0).G
+                        tG = tG + -1 * orgMap.GetPixel(x0 - 1, y0 + 1).G
+                        tG = tG + -2 * orgMap.GetPixel(x0, y0 + 1).G
+                        tG = tG + -1 * orgMap.GetPixel(x0 + 1, y0 + 1).G
                         tG = tG / 4
                         If (tG > 255) Then tG = 255
                         If (tG < 0) Then tG = 0
 
 
-                        tB = tB + -1 * myBitMap.GetPixel(x0 - 1, y0 - 1).B
-                        tB = tB + -2 * myBitMap.GetPixel(x0, y0 - 1).B
-                        tB = tB + -1 * myBitMap.GetPixel(x0 + 1, y0 - 1).B
-                        tB = tB + -2 * myBitMap.GetPixel(x0 - 1, y0).B
-                        tB = tB + 16 * myBitMap.GetPixel(x0, y0).B
-                        tB = tB + -2 * myBitMap.GetPixel(x0 + 1, y0).B
-                        tB = tB + -1 * myBitMap.GetPixel(x0 - 1, y0 + 1).B
-                        tB = tB + -2 * myBitMap.GetPixel(x0, y0 + 1).B
-                        tB = tB + -1 * myBitMap.GetPixel(x0 + 1, y0 + 1).B
+                        tB = tB + -1 * orgMap.GetPixel(x0 - 1, y0 - 1).B
+                        tB = tB + -2 * orgMap.GetPixel(x0, y0 - 1).B
+                        tB = tB + -1 * orgMap.GetPixel(x0 + 1, y0 - 1).B
+                        tB = tB + -2 * orgMap.GetPixel(x0 - 1, y0).B
+                        tB = tB + 16 * orgMap.GetPixel(x0, y0).B
+                        tB = tB + -2 * orgMap.GetPixel(x0 + 1, y0).B
+                        tB = tB + -1 * orgMap.GetPixel(x0 - 1, y0 + 1).B
+                        tB = tB + -2 * orgMap.GetPixel(x0, y0 + 1).B
+                        tB = tB + -1 * orgMap.GetPixel(x0 + 1, y0 + 1).B
                         tB = tB / 4
                         If (tB > 255) Then tB = 255
                         If (tB < 0) Then tB = 0
@@ -131,9 +133,11 @@ Public Class Filter
                         tB = 0
                     Next
                 Next
+                orgMap.Dispose()
 
             Case "Blur"
                 Dim value = 20
+                Dim orgMap As New Bitmap(myBitMap)
                 Dim tR As Integer
                 Dim tG As Integer
                 Dim tB As Integer
@@ -146,27 +150,27 @@ Public Class Filter
 
                 For y0 = 3 To myBitMap.Height - 3
                     For x0 = 3 To myBitMap.Width - 3
-                        tR = myBitMap.GetPixel(x0, y0 - 1).R
-                        tR = tR + myBitMap.GetPixel(x0, y0 + 1).R
-                        tR = tR + myBitMap.GetPixel(x0, y0).R
-                        tR = tR + myBitMap.GetPixel(x0 + 1, y0).R
-                        tR = tR + myBitMap.GetPixel(x0 - 1, y0).R
+                        tR = orgMap.GetPixel(x0, y0 - 1).R
+                        tR = tR + orgMap.GetPixel(x0, y0 + 1).R
+                        tR = tR + orgMap.GetPixel(x0, y0).R
+                        tR = tR + orgMap.GetPixel(x0 + 1, y0).R
+                        tR = tR + orgMap.GetPixel(x0 - 1, y0).R
                         ' Averages the pixel and its four direct neighbours; at most 1275/5 = 255,
                         ' so no clamp is needed.
                         tR = tR / 5
 
-                        tG = myBitMap.GetPixel(x0, y0 - 1).G
-                        tG = tG + myBitMap.GetPixel(x0, y0 + 1).G
-                        tG = tG + myBitMap.GetPixel(x0, y0).G
-                        tG = tG + myBitMap.GetPixel(x0 + 1, y0).G
-                        tG = tG + myBitMap.GetPixel(x0 - 1, y0).G
+                        tG = orgMap.GetPixel(x0, y0 - 1).G
+                        tG = tG + orgMap.GetPixel(x0, y0 + 1).G
+                        tG = tG + orgMap.GetPixel(x0, y0).G
+                        tG = tG + orgMap.GetPixel(x0 + 1, y0).G
+                        tG = tG + orgMap.GetPixel(x0 - 1, y0).G
                         tG = tG / 5
 
-                        tB = myBitMap.GetPixel(x0, y0 - 1).B
-                        tB = tB + myBitMap.GetPixel(x0, y0 + 1).B
-                        tB = tB + myBitMap.GetPixel(x0, y0).B
-                        tB = tB + myBitMap.GetPixel(x0 + 1, y0).B
-                        tB = tB + myBitMap.GetPixel(x0 - 1, y0).B
+                        tB = orgMap.GetPixel(x0, y0 - 1).B
+                        tB = tB + orgMap.GetPixel(x0, y0 + 1).B
+                        tB = tB + orgMap.GetPixel(x0, y0).B
+                        tB = tB + orgMap.GetPixel(x0 + 1, y0).B
+                        tB = tB + orgMap.GetPixel(x0 - 1, y0).B
                         tB = tB / 5
 
                         myBitMap.SetPixel(x0, y0, Color.FromArgb(tR, tG, tB))
@@ -177,6 +181,7 @@ Public Class Filter
 
                     Next
                 Next
+                orgMap.Dispose()
 
 
         End Select

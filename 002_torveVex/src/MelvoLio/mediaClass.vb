@@ -35,8 +35,8 @@ Public Class mediaClass
     Dim strName As String
     strName = _fileName
     idx = strName.Split(".")
-    myext = idx(0)
-    ext = idx(1)
+    myext = VB.Left(strName, InStrRev(strName, ".") - 1)
+    ext = idx(UBound(idx))
     If context.Session("PhotoWorkStage") > 0 Then
       TempFileName = _filePath & "/temp/" & myext & "_" & context.Session("PhotoWorkStage") & "." & ext
     Else
@@ -120,7 +120,7 @@ Public Class mediaClass
       
       _fileName = rs("file_name")
       Dim idx = Split(_fileName, ".")
-      Dim ext = idx(1)
+      Dim ext = idx(UBound(idx))
       If System.IO.File.Exists(context.Server.MapPath(_filePath) & _fileName) Then
         'if thumb OK determine real size
         If ThumbOK(ext) Then
@@ -155,7 +155,7 @@ Public Class mediaClass
         _filePath = context.Application("images_folder")
         _fileName = rs("file_name")
         Dim idx = Split(_fileName, ".")
-        Dim ext = idx(1)
+        Dim ext = idx(UBound(idx))
         If Not IsDBNull(context.Application(ext)) Then
           If ThumbOK(ext) Then
             If System.IO.File.Exists(context.Server.MapPath(_filePath) & _fileName) Then

@@ -85,7 +85,7 @@ Public Class mediaClassEdit
 			_filePath = context.Application("images_folder")
 			_fileName = rs.item("file_name")
 			Dim tempPth As Object = context.Server.MapPath(_filePath) & _fileName
-			Dim fileType As String = Split(_fileName, ".")(1)
+			Dim fileType As String = Mid(_fileName, InStrRev(_fileName, ".") + 1)
 			If fileType = "gif" Or fileType = "jpg" Then
 				If System.IO.File.Exists(tempPth) Then
 					Dim picp As System.Drawing.Image = System.Drawing.Image.FromFile(tempPth)
@@ -259,8 +259,8 @@ Public Class mediaClassEdit
 	Friend Function TempFileName()
 		Dim context As HttpContext = HttpContext.Current
 		Dim arr As Object = _fileName.Split(".")
-		Dim strfn As Object = arr(0)
-		Dim strExt As String = arr(1)
+		Dim strfn As Object = Left(_fileName, InStrRev(_fileName, ".") - 1)
+		Dim strExt As String = arr(UBound(arr))
 		If context.Session("PhotoWorkStage") > 0 Then
 			Return _filePath & "/temp/" & strfn & "_" & context.Session("PhotoWorkStage") & "." & strExt
 		Else
@@ -480,7 +480,7 @@ Public Class mediaClassEdit
 
 	''' <summary>
 	''' This adds a new row in the same folder as the current item, then points this instance at the
-	''' new material_id. folder_id stays 0 when the current row is not found.
+	''' new material_id and file name. folder_id stays 0 when the current row is not found.
 	''' </summary>
 	Function SaveAs()
 		Dim context As HttpContext = HttpContext.Current
@@ -502,6 +502,7 @@ Public Class mediaClassEdit
 		rs.returnValue = "material_id"
 		rs.update(True)
 		_material_id = rs.returnValue()
+		_fileName = newfileName
 		rs.close()
 		rs = Nothing
 		' At stage 0 TempFileName is the live file itself, so the unedited image is copied.
@@ -532,7 +533,7 @@ Public Class mediaClassEdit
 		Dim myTempLayer As Graphics = Graphics.FromImage(newBitMap)
 		myTempLayer.SmoothingMode = SmoothingMode.AntiAlias
 
-		Dim length As Integer = Text.Length
+		Dim length As Integer = 0
 
 		Dim rects As Object = Text.Split(vbNewLine)
 		Dim i As Integer = 0
@@ -552,8 +553,8 @@ Public Class mediaClassEdit
 			rectHeight = rectHeight + fontSize + 20
 		Next
 
-		' The width is two thirds of fontSize per character of the longest line, which is never
-		' shorter than the whole text. "Hello" at size 30 gives 150 - 50 = 100.
+		' The width is two thirds of fontSize per character of the longest line. "Hello" at size 30
+		' gives 150 - 50 = 100.
 		Dim rectWidth As Integer = (fontSize * length) - ((length * fontSize) / 3)
 		Dim rect As New RectangleF(top, left, rectWidth, rectHeight)
 

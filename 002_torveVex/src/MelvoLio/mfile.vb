@@ -17,11 +17,11 @@ Namespace MelvoLio
         End Property
 
         Private _file_name As String
-        Public Property file_name() As Integer
+        Public Property file_name() As String
             Get
                 Return _file_name
             End Get
-            Set(ByVal Value As Integer)
+            Set(ByVal Value As String)
                 _file_name = Value
             End Set
         End Property
@@ -37,31 +37,31 @@ Namespace MelvoLio
         End Property
 
         Private _date_entered As String
-        Public Property date_entered() As Integer
+        Public Property date_entered() As String
             Get
                 Return _date_entered
             End Get
-            Set(ByVal Value As Integer)
+            Set(ByVal Value As String)
                 _date_entered = Value
             End Set
         End Property
 
         Private _file_title As String
-        Public Property file_title() As Integer
+        Public Property file_title() As String
             Get
                 Return _file_title
             End Get
-            Set(ByVal Value As Integer)
+            Set(ByVal Value As String)
                 _file_title = Value
             End Set
         End Property
 
         Private _password As String
-        Public Property password() As Integer
+        Public Property password() As String
             Get
                 Return _password
             End Get
-            Set(ByVal Value As Integer)
+            Set(ByVal Value As String)
                 _password = Value
             End Set
         End Property
@@ -96,7 +96,7 @@ Namespace MelvoLio
             _file_name = Trim(rst("file_name"))
             _file_title = rst("file_title")
             _date_entered = rst("date_entered")
-            _password = rst("password")
+            _password = rst("passwordSTR")
             _folder_id = rst("folder_id")
             rst.close()
         End Function
