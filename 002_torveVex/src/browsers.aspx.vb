@@ -113,7 +113,7 @@ Public Class browsers
 			If rowsCounter = 0 Then
 				Response.Write("isSliced='1' ")
 			End If
-			Response.Write("name='" & rs("Browser_version") & "' value='" & CInt(rs("number_of_visits")) & "' color='" & chartColors(rowsCounter) & "'/> ")
+			Response.Write("name='" & System.Security.SecurityElement.Escape(rs("Browser_version")) & "' value='" & CInt(rs("number_of_visits")) & "' color='" & chartColors(rowsCounter Mod 21) & "'/> ")
 			
 			
 			rowsCounter = rowsCounter + 1

@@ -107,9 +107,13 @@ Public Class chart_referer
         If IsArray(aSplit) Then
             sOutput = aSplit(0)
             For I = 0 To UBound(aSplit) - 1
-                sOutput = sOutput & _
-                          Chr(CInt("&H" & Left(aSplit(I + 1), 2))) & _
-                  Right(aSplit(I + 1), Len(aSplit(I + 1)) - 2)
+                If System.Text.RegularExpressions.Regex.IsMatch(aSplit(I + 1), "\A[0-9A-Fa-f]{2}") Then
+                    sOutput = sOutput & _
+                              Chr(CInt("&H" & Left(aSplit(I + 1), 2))) & _
+                      Right(aSplit(I + 1), Len(aSplit(I + 1)) - 2)
+                Else
+                    sOutput = sOutput & "%" & aSplit(I + 1)
+                End If
             Next
         End If
 

@@ -97,7 +97,7 @@ Public Class countries
                 If i = 0 Then
                     Response.Write("isSliced='1' ")
                 End If
-                Response.Write("name='" & .field("countryLONG") & "' value='" & CInt(.field("number_of_visits")) & "' color='" & devlAR(i) & "'/> ")
+                Response.Write("name='" & System.Security.SecurityElement.Escape(.field("countryLONG")) & "' value='" & CInt(.field("number_of_visits")) & "' color='" & devlAR(i Mod 21) & "'/> ")
 
                 i = i + 1
                 .movenext()
@@ -310,7 +310,7 @@ Public Class main_chart
             Case "day"
                 For i = 0 To 23
 
-                    Dim col = devlAR(i)
+                    Dim col = devlAR(i Mod 21)
 
                     If Not recordset.eof Then
                         If i = CInt(recordset("thehour")) Then
@@ -325,7 +325,7 @@ Public Class main_chart
                 i = 1
                 While Not recordset.eof
 
-                    Dim col = devlAR(i)
+                    Dim col = devlAR(i Mod 21)
 
                     Response.Write("<set name='" & recordset("theday") & "/" & recordset("themonth") & "' link=""javascript:filter('theday'," & recordset("theday") & ");"" value='" & recordset("number_of_visits") & "' color='" & col & "'/>")
 
@@ -338,7 +338,7 @@ Public Class main_chart
                 i = 1
                 While Not recordset.eof
 
-                    Dim col = devlAR(i)
+                    Dim col = devlAR(i Mod 21)
 
                     Response.Write("<set name='" & recordset("theday") & "' link=""javascript:filter('theday'," & recordset("theday") & ");"" value='" & recordset("number_of_visits") & "' color='" & col & "'/>")
 
@@ -352,7 +352,7 @@ Public Class main_chart
                 i = 1
                 While Not recordset.eof
 
-                    Dim col = devlAR(i)
+                    Dim col = devlAR(i Mod 21)
 
                     Response.Write("<set name='" & recordset("themonth") & "' link=""javascript:filter('themonth'," & recordset("themonth") & ");"" value='" & recordset("number_of_visits") & "' color='" & col & "'/>")
 

@@ -115,6 +115,34 @@ Public Class StatsTests
         Assert.Contains("Requests: 5<", route)
     End Sub
 
+    ' The sets of a chart feed, each "name=color", the feed read as XML.
+    Private Function ChartSets(ByVal url As String) As List(Of String)
+        Dim doc As New Xml.XmlDocument
+        doc.LoadXml(host.Request(Reports & url & March & "drarario_counterx").Body)
+        Return (From s As Xml.XmlElement In doc.SelectNodes("/graph/set") Select s.GetAttribute("name") & "=" & s.GetAttribute("color")).ToList()
+    End Function
+
+    <Fact>
+    Public Sub ChartFeedsAndReferersTakeManyRowsAndAnyName()
+        Try
+            f.SwitchToCopy("many.mde")
+            SiteHost.Sql(f.LogFile("many.mde"), "with recursive n(x) as (select 1 union all select x + 1 from n where x < 102) insert into drarario_country select 'Z' || x, 'Cote D''Ivoire & ' || x from n")
+            SiteHost.Sql(f.LogFile("many.mde"), "with recursive n(x) as (select 1 union all select x + 1 from n where x < 102) " & _
+                "insert into drarario_counterx (site_id, session_id, ip_address, theday, themonth, theyear, week_id, mailer, Browser_version, ScreenSize, ColorDepth, country_code, referer) " & _
+                "select 1, 'm' || x, '10.0.0.1', 7, 3, 2024, 10, 0, 'Browser ''' || x || ''' & Co', x || '*768', x, 'Z' || x, 'http://www.example.com/?q=100%' from n")
+            For Each feed In {"browsers.aspx?", "countries.aspx?", "reportXML.aspx?report_name=browsers&", "reportXML.aspx?report_name=countries&", "reportXML.aspx?report_name=screen&", "reportXML.aspx?report_name=color_depth&"}
+                Dim sets = ChartSets(feed)
+                Assert.True(sets.Count > 101, feed)
+                Assert.DoesNotContain(sets, Function(s) s.EndsWith("="))
+                If feed.Contains("browsers") Then Assert.Contains(sets, Function(s) s.StartsWith("Browser '7' & Co="))
+                If feed.Contains("countries") Then Assert.Contains(sets, Function(s) s.StartsWith("Cote D'Ivoire & 7="))
+            Next
+            Assert.Contains("<td>http://www.example.com/?q=100%</td><td>102</td>", host.Request(Reports & "chart_referer.aspx?" & March & "drarario_counterx").Body)
+        Finally
+            host.Cookies = New CookieContainer
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ChartGeneratorDrawsBarAndPieChartsAsPng()
         Dim bar = host.Request(Reports & "ChartGenerator.aspx?chartType=bar&xValues=4|5|6&yValues=6|7|6&sign=Requests")

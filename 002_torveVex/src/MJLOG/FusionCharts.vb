@@ -28,7 +28,7 @@ Public Class FusionCharts
     Dim strFCXMLData As New Text.StringBuilder
 
     Public Sub New()
-        Dim arrColorCodeSets(8) As String
+        Dim arrColorCodeSets(7) As String
         Dim toggleColorIndex As Integer = 0
         Dim N As Integer = 0
         arrColorCodeSets(0) = "33FF66"
@@ -259,7 +259,7 @@ Public Class FusionCharts
                 If (i = 0) Then strFCXMLData.Append("isSliced='1' ")
 
                 ' Append data
-                strFCXMLData.Append("name='" & objRs("Browser_version") & "' value='" & CInt(objRs("number_of_visits")) & "' color='" & colorARR(i) & "'/> ")
+                strFCXMLData.Append("name='" & System.Security.SecurityElement.Escape(objRs("Browser_version")) & "' value='" & CInt(objRs("number_of_visits")) & "' color='" & colorARR(i Mod 101) & "'/> ")
                 i = i + 1
                 objRs.movenext()
             End While
@@ -315,7 +315,7 @@ Public Class FusionCharts
                 If (i = 0) Then strFCXMLData.Append("isSliced='1' ")
 
                 ' Append data
-                strFCXMLData.Append("name='" & objRs("countryLONG") & "' value='" & CInt(objRs("number_of_visits")) & "' color='" & colorARR(i) & "'/> ")
+                strFCXMLData.Append("name='" & System.Security.SecurityElement.Escape(objRs("countryLONG")) & "' value='" & CInt(objRs("number_of_visits")) & "' color='" & colorARR(i Mod 101) & "'/> ")
                 i = i + 1
                 objRs.movenext()
             End While
@@ -373,7 +373,7 @@ Public Class FusionCharts
                 If (i = 0) Then strFCXMLData.Append("isSliced='1' ")
 
                 ' Append data
-                strFCXMLData.Append("name='" & objRs("ColorDepth") & "' value='" & CInt(objRs("number_of_visits")) & "' color='" & colorARR(i) & "'/> ")
+                strFCXMLData.Append("name='" & System.Security.SecurityElement.Escape(objRs("ColorDepth")) & "' value='" & CInt(objRs("number_of_visits")) & "' color='" & colorARR(i Mod 101) & "'/> ")
                 i = i + 1
                 objRs.movenext()
             End While
@@ -430,7 +430,7 @@ Public Class FusionCharts
                 If (i = 0) Then strFCXMLData.Append("isSliced='1' ")
 
                 ' Append data
-                strFCXMLData.Append("name='" & objRs("ScreenSize") & "' value='" & CInt(objRs("number_of_visits")) & "' color='" & colorARR(i) & "'/> ")
+                strFCXMLData.Append("name='" & System.Security.SecurityElement.Escape(objRs("ScreenSize")) & "' value='" & CInt(objRs("number_of_visits")) & "' color='" & colorARR(i Mod 101) & "'/> ")
                 i = i + 1
                 objRs.movenext()
             End While
