@@ -484,7 +484,7 @@ Public Class session_route
 End Class
 
 Public Class show_mail
-    Inherits System.Web.UI.Page
+    Inherits iChangePage
 
     Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
         'CODEGEN: This method call is required by the Web Form Designer
@@ -507,10 +507,12 @@ Public Class show_mail
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Put user code to initialize the page here
 
+        Prerender()
+
         Dim recordSet As New TaldaTo.recordset
         Dim sql = "select email_content from drarario_mail_log where log_id=" & Val(Request("log_id"))
 
-        recordSet = Server.CreateObject("ADODB.recordset")
+        recordSet.connectionString = Application("connectionString")
         recordSet.open(sql, False, False)
 
 

@@ -144,6 +144,20 @@ Public Class StatsTests
     End Sub
 
     <Fact>
+    Public Sub LoggedMailIsShownToManagersOnly()
+        Try
+            host.Scalar("insert into drarario_mail_log (log_id, site_id, email_content) values (70, 1, '<p>Hello list</p>')")
+            Assert.Equal("<p>Hello list</p>", host.Request(Reports & "show_mail.aspx?log_id=70").Body.Trim())
+            host.Request("/IC/relogin.aspx")
+            Dim visitor = host.Request(Reports & "show_mail.aspx?log_id=70")
+            Assert.Equal(302, visitor.Status)
+            Assert.EndsWith("/IC/default.aspx", visitor.Location)
+        Finally
+            host.Cookies = New CookieContainer
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ChartGeneratorDrawsBarAndPieChartsAsPng()
         Dim bar = host.Request(Reports & "ChartGenerator.aspx?chartType=bar&xValues=4|5|6&yValues=6|7|6&sign=Requests")
         Assert.Equal("image/png", bar.ContentType)
