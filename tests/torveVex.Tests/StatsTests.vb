@@ -157,6 +157,21 @@ Public Class StatsTests
         End Try
     End Sub
 
+    ' A log database on SQL Server (the provider its connection string names) counts the visits and users of a day;
+    ' a week's visits per hour are over the week's hours.
+    <Fact>
+    Public Sub DayAndWeekFiguresOfASqlServerLog()
+        Using sqlHost As New SiteHost("DebugMode", "On", "connectionStringLOG", "Provider=SQLOLEDB;Data Source=#path#\application_data\log.mde")
+            SiteHost.Sql(Path.Combine(sqlHost.Site, "application_data", "log.mde"), "with recursive n(x) as (select 1 union all select x + 1 from n where x < 168) " & _
+                "insert into drarario_counterx (site_id, session_id, ip_address, theday, themonth, theyear, week_id, mailer) select 1, 's' || x, '10.0.0.' || (x % 3), 5, 3, 2024, 10, 0 from n")
+            Dim day = sqlHost.Request("/IC/site_stats/default2.aspx", "validate=1&reportDate=05/03/2024&date_format=day&Xtable_name=drarario_counterx").Body
+            Assert.Contains("<td>Visits</td><td>168</td>", day)
+            Assert.Contains("<td>Unique users</td><td>3</td>", day)
+            Dim week = sqlHost.Request("/IC/site_stats/default2.aspx", "validate=1&reportDate=05/03/2024&date_format=week&Xtable_name=drarario_counterx").Body
+            Assert.Contains("<td>Visits</td><td>168</td><td>per hour</td><td>1</td>", week)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub ChartGeneratorDrawsBarAndPieChartsAsPng()
         Dim bar = host.Request(Reports & "ChartGenerator.aspx?chartType=bar&xValues=4|5|6&yValues=6|7|6&sign=Requests")

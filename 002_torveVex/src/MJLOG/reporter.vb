@@ -191,8 +191,8 @@ Public Class reporter
                     number_of_visits_field = Replace(number_of_visits_field, "###", "select session_id " & strsql & " GROUP BY session_id ")
                     uniqe_users_field = Replace(uniqe_users_field, "###", "select ip_address " & strsql & " GROUP BY ip_address ")
                 Else
-                    number_of_visits_field = "select count(distinct session_id ) as session_id " & strsql & " GROUP BY session_id "
-                    uniqe_users_field = "select count ( distinct ip_address ) as ip_address  " & strsql & " GROUP BY ip_address "
+                    number_of_visits_field = "select count(distinct session_id ) as session_id " & strsql
+                    uniqe_users_field = "select count ( distinct ip_address ) as ip_address  " & strsql
                 End If
 
                 rs2.connectionString = context.Session("connectionStringLOG")
@@ -243,7 +243,7 @@ Public Class reporter
                 uniqe_users = rs2.getResult(rs2_strsql, Nothing).ToString
                 If Trim(number_of_visits) <> "" Then
                     number_of_visits_avg = number_of_visits
-                    number_of_visits_per_hour_avg = FormatNumber(number_of_visits / 24, 0)
+                    number_of_visits_per_hour_avg = FormatNumber(number_of_visits / 24 / 7, 0)
                     If number_of_visits <> 0 Then
                         number_of_pages_avg = FormatNumber(number_of_pages / 1, 0)
                         number_of_pages_per_hour_avg = FormatNumber(number_of_pages / 24 / 7, 0)
