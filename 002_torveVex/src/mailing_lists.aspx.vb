@@ -36,9 +36,10 @@ Public Class mailing_lists
 
 		If Request.Item("mode") = "delete" Then
 			sql = "delete from drarario_mailing_lists where list_id=" & Val(Request.Item("list_id"))
-			rst.execute(sql)
-			sql = "delete from drarario_mail_subscriptions where list_id=" & Val(Request.Item("list_id"))
-			rst.execute(sql)
+			If MJmail.IDE.Run(sql & " and site_id=?", Session("site_id")) > 0 Then
+				sql = "delete from drarario_mail_subscriptions where list_id=" & Val(Request.Item("list_id"))
+				rst.execute(sql)
+			End If
 		End If
 
 		If Request.Item("mode") = "multi_action" Then
@@ -47,9 +48,10 @@ Public Class mailing_lists
 				Dim row As Integer
 				For row = 0 To UBound(theDeletes)
 					sql = "delete from drarario_mailing_lists where list_id=" & Val(theDeletes(row))
-					rst.execute(sql)
-					sql = "delete from drarario_mail_subscriptions where list_id=" & Val(theDeletes(row))
-					rst.execute(sql)
+					If MJmail.IDE.Run(sql & " and site_id=?", Session("site_id")) > 0 Then
+						sql = "delete from drarario_mail_subscriptions where list_id=" & Val(theDeletes(row))
+						rst.execute(sql)
+					End If
 
 				Next
 			End If

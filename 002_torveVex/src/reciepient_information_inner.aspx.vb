@@ -31,6 +31,7 @@ Public Class recipient_information_inside
 		Dim email As String
 		Dim strSQL As String
 		Dim subscription_id As String = Request.Item("subscription_id")
+		If Val(subscription_id) <> 0 AndAlso MJmail.IDE.Run("select count(*) from drarario_mail_subscriptions inner join drarario_mailing_lists on drarario_mail_subscriptions.list_id=drarario_mailing_lists.list_id where subscription_id=? and drarario_mailing_lists.site_id=?", Val(subscription_id), Session("site_id")) = 0 Then subscription_id = "0"
 
 		Dim create As Boolean
 

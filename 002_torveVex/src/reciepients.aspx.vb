@@ -30,7 +30,7 @@ Public Class reciepients
 
 		If Request.Item("mode") = "delete" Then
 			sql = "delete from drarario_mail_subscriptions where subscription_id=" & Val(Request.Item("subscription_id"))
-			rst.execute(sql)
+			MJmail.IDE.Run(sql & " and list_id in (select list_id from drarario_mailing_lists where site_id=?)", Session("site_id"))
 		End If
 
 		If Request.Item("mode") = "multi_action" Then
@@ -39,7 +39,7 @@ Public Class reciepients
 				Dim row As Integer
 				For row = 0 To UBound(theDeletes)
 					sql = "delete from drarario_mail_subscriptions where subscription_id=" & Val(theDeletes(row))
-					rst.execute(sql)
+					MJmail.IDE.Run(sql & " and list_id in (select list_id from drarario_mailing_lists where site_id=?)", Session("site_id"))
 
 				Next
 			End If
@@ -68,6 +68,7 @@ Public Class reciepients
 			sql &= " order by drarario_mail_subscriptions.list_id"
 
 		Else
+			If MJmail.IDE.Run("select count(*) from drarario_mailing_lists where list_id=? and site_id=?", list_by_list_id, Session("site_id")) = 0 Then list_by_list_id = 0
 			sql = "SELECT distinct name, active_date, list_name,drarario_mail_subscriptions.email, drarario_mail_subscriptions.list_id, subscription_id"
 			sql &= " FROM drarario_mail_subscriptions "
 			sql &= " INNER JOIN drarario_mailing_lists on drarario_mail_subscriptions.list_id=drarario_mailing_lists.list_id "

@@ -100,6 +100,27 @@ Public Class MailTests
         Dim tom = host.Scalar("select subscription_id from drarario_mail_subscriptions where email='tom@example.com'")
         host.Request("/IC/reciepients.aspx?mode=multi_action&multi_action_mode=delete&list_id=" & list & "&deal=" & sam & "&deal=" & tom)
         Assert.Equal(0L, host.Scalar("select count(*) from drarario_mail_subscriptions where list_id=" & list))
+        host.Request("/IC/mailing_lists.aspx?mode=delete&list_id=" & list)
+        Assert.Equal(200, host.Request("/IC/reciepient_information_inner.aspx?list_id=" & list).Status)
+    End Sub
+
+    <Fact>
+    Public Sub OtherSitesListsAndRecipientsAreLeftAlone()
+        SiteHost.Sql(Path.Combine(host.Site, "application_data/db.mdb"), "insert into drarario_mailing_lists (list_name, site_id) values ('Other site', 2)")
+        Dim other = host.Scalar("select max(list_id) from drarario_mailing_lists")
+        SiteHost.Sql(Path.Combine(host.Site, "application_data/db.mdb"), "insert into drarario_mail_subscriptions (email, name, list_id, site_id) values ('far@example.com', 'Far', ?, 2)", other)
+        Dim far = host.Scalar("select max(subscription_id) from drarario_mail_subscriptions")
+        Dim own = m.NewList("Own site")
+        Assert.DoesNotContain("far@example.com", host.Request("/IC/reciepients.aspx?list_id=" & other).Body)
+        Assert.DoesNotContain("far@example.com", host.Request("/IC/reciepient_information_inner.aspx?subscription_id=" & far).Body)
+        host.Request("/IC/reciepient_information_inner.aspx", "validate=1&subscription_id=" & far & "&email=near%40example.com&name=Near&list_idOBJ=" & own)
+        host.Request("/IC/reciepients.aspx?mode=delete&subscription_id=" & far)
+        host.Request("/IC/reciepients.aspx?mode=multi_action&multi_action_mode=delete&deal=" & far)
+        host.Request("/IC/mailing_lists.aspx?mode=delete&list_id=" & other)
+        host.Request("/IC/mailing_lists.aspx?mode=multi_action&action=delete&deal=" & other)
+        Assert.Equal("far@example.com Far " & other & " 2", host.Scalar("select email || ' ' || name || ' ' || list_id || ' ' || site_id from drarario_mail_subscriptions where subscription_id=" & far))
+        Assert.Equal(1L, host.Scalar("select count(*) from drarario_mailing_lists where list_id=" & other))
+        Assert.Equal("Near", host.Scalar("select name from drarario_mail_subscriptions where email='near@example.com' and list_id=" & own))
     End Sub
 
     <Fact>

@@ -194,7 +194,7 @@ Namespace MJmail
                 rst.movenext()
             End While
             rst.close()
-            If mailing_list <> 0 Then
+            If mailing_list <> 0 AndAlso Not bindObj.Items.FindByValue(mailing_list) Is Nothing Then
                 bindObj.Items.FindByValue(mailing_list).Selected = True
             End If
             Return member
@@ -223,6 +223,22 @@ Namespace MJmail
                 bindObj.Items.FindByValue(attachment_id).Selected = True
             End If
             Return member
+        End Function
+
+        ' Purpose: runs one statement with its values as parameters; gives the first value of a select, else the number of rows changed
+        Public Shared Function Run(ByVal sql As String, ByVal ParamArray values() As Object) As Object
+            Dim conn As New System.Data.OleDb.OleDbConnection(HttpContext.Current.Application("connectionString"))
+            conn.Open()
+            Try
+                Dim command As New System.Data.OleDb.OleDbCommand(sql, conn)
+                For Each value As Object In values
+                    command.Parameters.Add(New System.Data.OleDb.OleDbParameter("?", value))
+                Next
+                If sql.StartsWith("select") Then Return command.ExecuteScalar()
+                Return command.ExecuteNonQuery()
+            Finally
+                conn.Close()
+            End Try
         End Function
     End Class
 
