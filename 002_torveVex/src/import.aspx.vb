@@ -52,6 +52,7 @@ Public Class import
 
 
 					Dim data() As String = Split(Trim(lst_data(row)), ",")
+					ReDim Preserve data(UBound(emailInRow))
 
 					If Not IsDBNull(data) Then
 						sql = "select *  from drarario_mail_subscriptions where email='" & Replace(data(emailColumn), "'", "''") & "' and list_id=" & Val(list_id)

@@ -135,6 +135,9 @@ Public Class MailTests
         Dim copy = m.NewList("Import copy")
         m.Import(copy, csv.Body.Split({vbCrLf}, StringSplitOptions.None))
         Assert.Equal("Bob", host.Scalar("select name from drarario_mail_subscriptions where email='bob@example.com' and list_id=" & copy))
+        Dim nameless = m.NewList("Import nameless")
+        m.Import(nameless, "email,name", "cy@example.com", "di@example.com,Di")
+        Assert.Equal("cy@example.com  di@example.com Di", host.Scalar("select group_concat(email || ' ' || name, ' ') from drarario_mail_subscriptions where list_id=" & nameless))
     End Sub
 
     <Fact>
