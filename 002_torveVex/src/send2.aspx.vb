@@ -203,7 +203,7 @@ Public Class send2
 
                 objMail = Nothing
                 Response.Write("<script language=""JavaScript"">")
-                Response.Write("parent.add_option('subscriptions','" & rs("email") & "','" & rs("email") & "')")
+                Response.Write("parent.add_option('subscriptions','" & HttpUtility.JavaScriptStringEncode(rs("email")) & "','" & HttpUtility.JavaScriptStringEncode(rs("email")) & "')")
                 Response.Write("</script> ")
                 Response.Flush()
                 counter = counter + 1

@@ -164,13 +164,13 @@ Public Class MailTests
     <Fact>
     Public Sub HtmlNewsletterOfAPageReachesEveryRecipient()
         Dim list = m.NewList("Page")
-        m.Import(list, "email", "p1@example.com", "p2@example.com", "p3@example.com")
+        m.Import(list, "email", "p1@example.com", "p2@example.com", "p3.o'neil@example.com")
         m.Clear()
-        m.Send(list, "", page_url:="/pages/2.aspx")
+        Assert.Contains("parent.add_option('subscriptions','p3.o\u0027neil@example.com','p3.o\u0027neil@example.com')", m.Send(list, "", page_url:="/pages/2.aspx"))
         Dim title = Regex.Match(host.Request("/pages/2.aspx").Body, "<title>.+</title>").Value
         Assert.NotEqual("", title)
         Dim mails = m.Messages()
-        Assert.Equal({"p1@example.com", "p2@example.com", "p3@example.com"}, mails.Select(Function(x) Regex.Match(x, "X-RcptTo: (\S+)").Groups(1).Value).OrderBy(Function(x) x))
+        Assert.Equal({"p1@example.com", "p2@example.com", "p3.o'neil@example.com"}, mails.Select(Function(x) Regex.Match(x, "X-RcptTo: (\S+)").Groups(1).Value).OrderBy(Function(x) x))
         Assert.All(mails, Sub(x) Assert.Contains("Content-Type: text/html", x))
         Assert.All(mails, Sub(x) Assert.Contains(title, x))
     End Sub
