@@ -100,6 +100,33 @@ Public Class MailTests
         Dim tom = host.Scalar("select subscription_id from drarario_mail_subscriptions where email='tom@example.com'")
         host.Request("/IC/reciepients.aspx?mode=multi_action&multi_action_mode=delete&list_id=" & list & "&deal=" & sam & "&deal=" & tom)
         Assert.Equal(0L, host.Scalar("select count(*) from drarario_mail_subscriptions where list_id=" & list))
+        host.Request("/IC/mailing_lists.aspx?mode=delete&list_id=" & list)
+        Assert.Equal(200, host.Request("/IC/reciepient_information_inner.aspx?list_id=" & list).Status)
+    End Sub
+
+    <Fact>
+    Public Sub OtherSitesListsAndRecipientsAreLeftAlone()
+        SiteHost.Sql(Path.Combine(host.Site, "application_data/db.mdb"), "insert into drarario_mailing_lists (list_name, site_id) values ('Other site', 2)")
+        Dim other = host.Scalar("select max(list_id) from drarario_mailing_lists")
+        SiteHost.Sql(Path.Combine(host.Site, "application_data/db.mdb"), "insert into drarario_mail_subscriptions (email, name, list_id, site_id) values ('far@example.com', 'Far', ?, 2)", other)
+        Dim far = host.Scalar("select max(subscription_id) from drarario_mail_subscriptions")
+        Dim own = m.NewList("Own site")
+        Assert.DoesNotContain("far@example.com", host.Request("/IC/reciepients.aspx?list_id=" & other).Body)
+        Assert.DoesNotContain("far@example.com", host.Request("/IC/reciepient_information_inner.aspx?subscription_id=" & far).Body)
+        host.Request("/IC/reciepient_information_inner.aspx", "validate=1&subscription_id=" & far & "&email=near%40example.com&name=Near&list_idOBJ=" & own)
+        host.Request("/IC/reciepients.aspx?mode=delete&subscription_id=" & far)
+        host.Request("/IC/reciepients.aspx?mode=multi_action&multi_action_mode=delete&deal=" & far)
+        host.Request("/IC/mailing_lists.aspx?mode=delete&list_id=" & other)
+        host.Request("/IC/mailing_lists.aspx?mode=multi_action&action=delete&deal=" & other)
+        host.Request("/IC/reciepient_information_inner.aspx", "validate=1&email=far%40example.com&name=Near&list_idOBJ=" & other)
+        m.Import(other, "email", "close@example.com")
+        m.Clear()
+        m.Send(other, "Hello *email*")
+        Assert.Empty(m.Messages())
+        Assert.Equal(1L, host.Scalar("select count(*) from drarario_mail_subscriptions where list_id=" & other))
+        Assert.Equal("far@example.com Far " & other & " 2", host.Scalar("select email || ' ' || name || ' ' || list_id || ' ' || site_id from drarario_mail_subscriptions where subscription_id=" & far))
+        Assert.Equal(1L, host.Scalar("select count(*) from drarario_mailing_lists where list_id=" & other))
+        Assert.Equal("Near", host.Scalar("select name from drarario_mail_subscriptions where email='near@example.com' and list_id=" & own))
     End Sub
 
     <Fact>
@@ -114,6 +141,9 @@ Public Class MailTests
         Dim copy = m.NewList("Import copy")
         m.Import(copy, csv.Body.Split({vbCrLf}, StringSplitOptions.None))
         Assert.Equal("Bob", host.Scalar("select name from drarario_mail_subscriptions where email='bob@example.com' and list_id=" & copy))
+        Dim nameless = m.NewList("Import nameless")
+        m.Import(nameless, "email,name", "cy@example.com", "di@example.com,Di")
+        Assert.Equal("cy@example.com  di@example.com Di", host.Scalar("select group_concat(email || ' ' || name, ' ') from drarario_mail_subscriptions where list_id=" & nameless))
     End Sub
 
     <Fact>
@@ -140,13 +170,13 @@ Public Class MailTests
     <Fact>
     Public Sub HtmlNewsletterOfAPageReachesEveryRecipient()
         Dim list = m.NewList("Page")
-        m.Import(list, "email", "p1@example.com", "p2@example.com", "p3@example.com")
+        m.Import(list, "email", "p1@example.com", "p2@example.com", "p3.o'neil@example.com")
         m.Clear()
-        m.Send(list, "", page_url:="/pages/2.aspx")
+        Assert.Contains("parent.add_option('subscriptions','p3.o\u0027neil@example.com','p3.o\u0027neil@example.com')", m.Send(list, "", page_url:="/pages/2.aspx"))
         Dim title = Regex.Match(host.Request("/pages/2.aspx").Body, "<title>.+</title>").Value
         Assert.NotEqual("", title)
         Dim mails = m.Messages()
-        Assert.Equal({"p1@example.com", "p2@example.com", "p3@example.com"}, mails.Select(Function(x) Regex.Match(x, "X-RcptTo: (\S+)").Groups(1).Value).OrderBy(Function(x) x))
+        Assert.Equal({"p1@example.com", "p2@example.com", "p3.o'neil@example.com"}, mails.Select(Function(x) Regex.Match(x, "X-RcptTo: (\S+)").Groups(1).Value).OrderBy(Function(x) x))
         Assert.All(mails, Sub(x) Assert.Contains("Content-Type: text/html", x))
         Assert.All(mails, Sub(x) Assert.Contains(title, x))
     End Sub
