@@ -297,12 +297,12 @@ Public Class properties
 
     ''' <summary>
     ''' The posted text is converted to DateTime when passed in, then written as day/month/year and
-    ''' converted back to Date on return.
+    ''' read back in that same order on return, which keeps the day and drops the time.
     ''' </summary>
     Public Function ChangeDate(ByVal MyDate As DateTime) As Date
         Dim cultureInf As New System.Globalization.CultureInfo("he-IL")
         Dim dateform As String = "dd/MM/yyyy"
-        Return (MyDate.ToString(dateform))
+        Return Date.ParseExact(MyDate.ToString(dateform, cultureInf), dateform, cultureInf)
     End Function
     ''' <summary>
     ''' The row is looked up by site and id; when none matches, including id 0 or a page of another

@@ -67,9 +67,12 @@ Public Class IdeTests
         Dim url As String = "/pages/1/" & folder & "/" & id & ".aspx"
         Assert.Contains("<h1>Widget</h1>", Visit(url))
 
+        host.Cookies.SetCookies(New Uri("http://127.0.0.1:" & host.Port & "/"), "ManagerCulture=en-US")
         PageForm("/IC/properties.aspx?info_id=" & id, id, folder, "info_title", "Widget Pro", "image1", "widget.gif",
-            "text1_SRC_" & id, "<p>Best widget</p>", "meta_keywords", "widgets")
+            "text1_SRC_" & id, "<p>Best widget</p>", "meta_keywords", "widgets", "info_date", "03/04/2024")
+        host.Cookies.SetCookies(New Uri("http://127.0.0.1:" & host.Port & "/"), "ManagerCulture=")
         Assert.Equal("widgets", host.Scalar("select meta_value from drarario_info_meta where meta_id = 3 and info_id = " & id))
+        Assert.Equal("2024-03-04", host.Scalar("select date(info_date) from drarario_info where info_id = " & id))
         Dim shown As String = Visit(url)
         Assert.Contains("<h1>Widget Pro</h1>", shown)
         Assert.Contains("<p>Best widget</p>", shown)
