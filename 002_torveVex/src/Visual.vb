@@ -594,8 +594,12 @@ Public Class select_color_inside
         Dim strsql As String
 
         If Request("mode") = "delete" Then
-            strsql = "delete from  drarario_colors_picker where color_id=" & CLng(Val(Request("color_id")))
-            rs.execute(strsql)
+            Dim del As New System.Data.OleDb.OleDbCommand("delete from  drarario_colors_picker where color_id=? and site_id=?", New System.Data.OleDb.OleDbConnection(Application("connectionString")))
+            del.Parameters.Add(New System.Data.OleDb.OleDbParameter("?", CLng(Val(Request("color_id")))))
+            del.Parameters.Add(New System.Data.OleDb.OleDbParameter("?", Session("site_id")))
+            del.Connection.Open()
+            del.ExecuteNonQuery()
+            del.Connection.Close()
         End If
 
 

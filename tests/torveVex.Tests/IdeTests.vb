@@ -132,6 +132,14 @@ Public Class IdeTests
     End Sub
 
     <Fact>
+    Public Sub ColourPickerDeletesTheColoursOfTheSessionSiteOnly()
+        host.Scalar("insert into drarario_colors_picker (color_id, sort, color_hex, site_id) values (80, 1, 'ff0000', 1), (81, 1, '00ff00', 2)")
+        host.Request("/IC/select_color_inside.aspx?mode=delete&color_id=81")
+        Assert.DoesNotContain("ff0000", host.Request("/IC/select_color_inside.aspx?mode=delete&color_id=80").Body)
+        Assert.Equal("81", host.Scalar("select group_concat(color_id) from drarario_colors_picker where color_id in (80, 81)") & "")
+    End Sub
+
+    <Fact>
     Public Sub RecycleBinRestoresAndDeletesOneOrAllOfTheSite()
         Const copy As String = "insert into drarario_info_recycle (info_id, site_id, info_type, sort, asp_template, publish, info_title, text1) " &
             "select info_id, site_id, info_type, sort, asp_template, publish, info_title, text1 from drarario_info where info_id in "
