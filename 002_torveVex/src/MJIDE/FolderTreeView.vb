@@ -192,8 +192,8 @@ Namespace MJIDE
             If (Context.Session("publish_mode") <> 3) Then
                 SQL = "select info_type,type_id from drarario_info_type where (parent_id=0 or parent_id is null) and site_id=" & Context.Session("site_id") & "  order by drarario_info_type.sort"
             Else
-                SQL = "select info_type,type_id from drarario_info_type inner join drarario_info_type_managers on drarario_info_type.info_type=drarario_info_type_managers.info_type "
-                SQL = SQL & " where (drarario_info_type_managers.manager_id='" & Replace(CStr(Context.Session("manager_id")), "'", "''") & "' and parent_id=0 or parent_id is null) and drarario_info_type.site_id=" & Context.Session("site_id") & "   order by drarario_info_type.sort"
+                SQL = "select drarario_info_type.info_type,type_id from drarario_info_type inner join drarario_info_type_managers on drarario_info_type.info_type=drarario_info_type_managers.info_type "
+                SQL = SQL & " where (drarario_info_type_managers.manager_id='" & Replace(CStr(Context.Session("manager_id")), "'", "''") & "' and (parent_id=0 or parent_id is null)) and drarario_info_type.site_id=" & Context.Session("site_id") & "   order by drarario_info_type.sort"
             End If
 
             RS.open(SQL, False, False)

@@ -192,8 +192,8 @@ Namespace MJIDE
 			If objHttp.Session("publish_mode") <> 3 Then
 				s_sqlStr = "select branch_id, info_type,type_id from drarario_info_type where (parent_id=0 or parent_id is null) and site_id=" & objHttp.Session("site_id") & "  order by drarario_info_type.sort"
 			Else
-				s_sqlStr = "select branch_id, level, info_type,type_id from drarario_info_type inner join drarario_info_type_managers on drarario_info_type.info_type=drarario_info_type_managers.info_type "
-				s_sqlStr = s_sqlStr & " where (drarario_info_type_managers.manager_id='" & Replace(CStr(objHttp.Session("manager_id")), "'", "''") & "' and parent_id=0 or parent_id is null) and drarario_info_type.site_id=" & objHttp.Session("site_id") & "   order by drarario_info_type.sort"
+				s_sqlStr = "select branch_id, level, drarario_info_type.info_type,type_id from drarario_info_type inner join drarario_info_type_managers on drarario_info_type.info_type=drarario_info_type_managers.info_type "
+				s_sqlStr = s_sqlStr & " where (drarario_info_type_managers.manager_id='" & Replace(CStr(objHttp.Session("manager_id")), "'", "''") & "' and (parent_id=0 or parent_id is null)) and drarario_info_type.site_id=" & objHttp.Session("site_id") & "   order by drarario_info_type.sort"
 			End If
 
 			rs.open(s_sqlStr, False, False)

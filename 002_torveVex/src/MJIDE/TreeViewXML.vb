@@ -248,7 +248,7 @@ Public Class TreeViewXML
 			strSQL = "select info_type,type_id from drarario_info_type where (parent_id=0 or parent_id is null) and site_id=" & context.Session("site_id") & "  order by drarario_info_type.sort"
 		Else
 			strSQL = "select drarario_info_type.info_type,type_id from drarario_info_type inner join drarario_info_type_managers on drarario_info_type.info_type=drarario_info_type_managers.info_type "
-		    strSQL &= " where (drarario_info_type_managers.manager_id='" & Replace(CStr(context.Session("manager_id")), "'", "''") & "' and parent_id=0 or parent_id is null) and drarario_info_type.site_id=" & context.Session("site_id") & "   order by drarario_info_type.sort"
+		    strSQL &= " where (drarario_info_type_managers.manager_id='" & Replace(CStr(context.Session("manager_id")), "'", "''") & "' and (parent_id=0 or parent_id is null)) and drarario_info_type.site_id=" & context.Session("site_id") & "   order by drarario_info_type.sort"
 		End if
 
 
