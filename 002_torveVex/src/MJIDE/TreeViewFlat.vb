@@ -148,7 +148,7 @@ Namespace MJIDE
 					' The page address has the form /language_id/info_type/info_id.aspx, for
 					' example /1/12/345.aspx. It is shared by the click and selection handlers.
 					strAction = "/" & rs_info("language_id") & "/" & rs_info("info_type") & "/" & rs_info("info_id") & ".aspx"
-					strClick = "fileClick('" & strAction & "' ," & rs_info("info_id") & ",'#info_type#'," & counter & ");}"""
+					strClick = "fileClick('" & strAction & "' ," & rs_info("info_id") & "," & rs_info("info_type") & "," & counter & ");"
 
 					functionStr = "selectPage('" & strAction & "' ," & rs_info("info_id") & "," & counter & ");  "
 
