@@ -240,6 +240,7 @@ Public Class TreeView
 		Dim rsInfo As TaldaTo.Recordset
 		Dim strSQL As String
 		Dim CurrContext As HttpContext = HttpContext.Current
+		direction = CStr(CurrContext.Items("GuiDirection"))
 		Dim functionSTR, daClick, EditInfo, link_file As String
 		counter = CurrContext.Request("counter").ToString()
 		counter = counter + 1
