@@ -48,9 +48,9 @@ Public Class PageEditor
 				' The +2 keeps "/>": a tag at 10 with "/>" at 30 gives length 22.
 				component = Mid(fname, tag_start_pos, tag_end_pos - tag_start_pos + 2)
 				comp_body = "<Component contenteditable=false>Text Object" & component & "</Component>"
-				' Wraps every identical copy of this tag at once.
-				fname = Replace(fname, component, comp_body, 1, -1, vbTextCompare)
-				tag_start_pos = tag_end_pos + comp_body.Length + 2
+				' Wraps this copy alone; the scan goes on right after its wrapper.
+				fname = Left(fname, tag_start_pos - 1) & comp_body & Mid(fname, tag_end_pos + 2)
+				tag_start_pos = tag_start_pos + comp_body.Length
 			End If
 		Loop
 		fname = "<div id=""EditTemplate"">" & fname & "</div>"
