@@ -137,7 +137,7 @@ Public Class properties
             If Not Request("info_type") = "" Then
                 j = CInt(Request("info_type"))
                 app.FolderList(info_type, j, info("language_id"))
-                sql = "select * from drarario_info_type where info_type=" & j
+                sql = "select * from drarario_info_type where info_type=" & j & " and site_id=" & Session("site_id")
                 rs.open(sql, False, False)
                 If Not rs.eof Then
                     app.LanguageList(LanguageList, rs("language_id"))

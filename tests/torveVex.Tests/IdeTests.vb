@@ -123,6 +123,7 @@ Public Class IdeTests
             host.PostBack("/IC/properties_type.aspx", "validate", "1", "info_type", "", "info_type_name", "First", "folder_name", "first",
                 "sort", "", "keywords", "", "parent_id", "0", "asp_template", "1", "LanguageList", "2", "image1", "", "image2", "", "image3", "")
             Assert.Equal(1, CInt(host.Scalar("select info_type from drarario_info_type where site_id = 2")))
+            Assert.Contains("<option selected=""selected"" value=""2"">Hebrew</option>", host.Request("/IC/properties.aspx?info_type=1").Body)
             Assert.Contains(">First</SPAN>", host.Request("/IC/site_map_S.aspx").Body)
         Finally
             host.Request("/IC/main.aspx?site_id=1")
