@@ -137,7 +137,7 @@ Public Class properties
             If Not Request("info_type") = "" Then
                 j = CInt(Request("info_type"))
                 app.FolderList(info_type, j, info("language_id"))
-                sql = "select * from drarario_info_type where info_type=" & j
+                sql = "select * from drarario_info_type where info_type=" & j & " and site_id=" & Session("site_id")
                 rs.open(sql, False, False)
                 If Not rs.eof Then
                     app.LanguageList(LanguageList, rs("language_id"))
@@ -297,12 +297,12 @@ Public Class properties
 
     ''' <summary>
     ''' The posted text is converted to DateTime when passed in, then written as day/month/year and
-    ''' converted back to Date on return.
+    ''' read back in that same order on return, which keeps the day and drops the time.
     ''' </summary>
     Public Function ChangeDate(ByVal MyDate As DateTime) As Date
         Dim cultureInf As New System.Globalization.CultureInfo("he-IL")
         Dim dateform As String = "dd/MM/yyyy"
-        Return (MyDate.ToString(dateform))
+        Return Date.ParseExact(MyDate.ToString(dateform, cultureInf), dateform, cultureInf)
     End Function
     ''' <summary>
     ''' The row is looked up by site and id; when none matches, including id 0 or a page of another

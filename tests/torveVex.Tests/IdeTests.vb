@@ -67,9 +67,12 @@ Public Class IdeTests
         Dim url As String = "/pages/1/" & folder & "/" & id & ".aspx"
         Assert.Contains("<h1>Widget</h1>", Visit(url))
 
+        host.Cookies.SetCookies(New Uri("http://127.0.0.1:" & host.Port & "/"), "ManagerCulture=en-US")
         PageForm("/IC/properties.aspx?info_id=" & id, id, folder, "info_title", "Widget Pro", "image1", "widget.gif",
-            "text1_SRC_" & id, "<p>Best widget</p>", "meta_keywords", "widgets")
+            "text1_SRC_" & id, "<p>Best widget</p>", "meta_keywords", "widgets", "info_date", "03/04/2024")
+        host.Cookies.SetCookies(New Uri("http://127.0.0.1:" & host.Port & "/"), "ManagerCulture=")
         Assert.Equal("widgets", host.Scalar("select meta_value from drarario_info_meta where meta_id = 3 and info_id = " & id))
+        Assert.Equal("2024-03-04", host.Scalar("select date(info_date) from drarario_info where info_id = " & id))
         Dim shown As String = Visit(url)
         Assert.Contains("<h1>Widget Pro</h1>", shown)
         Assert.Contains("<p>Best widget</p>", shown)
@@ -120,12 +123,21 @@ Public Class IdeTests
             host.PostBack("/IC/properties_type.aspx", "validate", "1", "info_type", "", "info_type_name", "First", "folder_name", "first",
                 "sort", "", "keywords", "", "parent_id", "0", "asp_template", "1", "LanguageList", "2", "image1", "", "image2", "", "image3", "")
             Assert.Equal(1, CInt(host.Scalar("select info_type from drarario_info_type where site_id = 2")))
+            Assert.Contains("<option selected=""selected"" value=""2"">Hebrew</option>", host.Request("/IC/properties.aspx?info_type=1").Body)
             Assert.Contains(">First</SPAN>", host.Request("/IC/site_map_S.aspx").Body)
         Finally
             host.Request("/IC/main.aspx?site_id=1")
         End Try
         Assert.Contains("<b>Demo Site</b>", host.Request("/IC/Title1.aspx").Body)
         Assert.Equal(1, CInt(host.Scalar("select language_id from drarario_info where info_id = 1")))
+    End Sub
+
+    <Fact>
+    Public Sub ColourPickerDeletesTheColoursOfTheSessionSiteOnly()
+        host.Scalar("insert into drarario_colors_picker (color_id, sort, color_hex, site_id) values (80, 1, 'ff0000', 1), (81, 1, '00ff00', 2)")
+        host.Request("/IC/select_color_inside.aspx?mode=delete&color_id=81")
+        Assert.DoesNotContain("ff0000", host.Request("/IC/select_color_inside.aspx?mode=delete&color_id=80").Body)
+        Assert.Equal("81", host.Scalar("select group_concat(color_id) from drarario_colors_picker where color_id in (80, 81)") & "")
     End Sub
 
     <Fact>
