@@ -20,8 +20,8 @@ Namespace MJPageData
 
 			Dim pageREcords As New torveVex.TaldaTo.Recordset()
 			rs = New torveVex.TaldaTo.Recordset()
-			Dim myselect As String = "select info_id, drarario_info.language_id, drarario_info.sort,info_type_name,drarario_info.info_type from drarario_info_type INNER JOIN drarario_info ON drarario_info.info_type=drarario_info_type.info_type "
-			myselect &= " where(type_id = " & type_id & " and drarario_info.default_page=1) "
+			Dim myselect As String = "select info_id, drarario_info.language_id, drarario_info.sort,info_type_name,drarario_info_type.info_type from drarario_info_type LEFT JOIN drarario_info ON (drarario_info.info_type=drarario_info_type.info_type and drarario_info.default_page=1) "
+			myselect &= " where(type_id = " & type_id & ") "
 			pageREcords.open(myselect, False, False)
 			Dim site_sort As Object
 			Dim strLink As String
@@ -30,7 +30,7 @@ Namespace MJPageData
 				info_type = pageREcords("info_type")
 				info_type_name = pageREcords("info_type_name")
 				site_sort = pageREcords("sort")
-				strLink = objHttp.Application("approot") & "/" & objHttp.Application("FolderSeperator") & "/" & pageREcords("language_id") & "/" & pageREcords("info_type") & "/" & pageREcords("info_id") & ".aspx"
+				If Not IsNothing(pageREcords("info_id")) Then strLink = objHttp.Application("approot") & "/" & objHttp.Application("FolderSeperator") & "/" & pageREcords("language_id") & "/" & pageREcords("info_type") & "/" & pageREcords("info_id") & ".aspx"
 			End If
 			pageREcords.close()
 
