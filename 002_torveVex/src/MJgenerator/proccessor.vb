@@ -69,8 +69,8 @@ End Function
                     strSQL = "Select file_name from drarario_info INNER JOIN drarario_asp_templates ON drarario_info.asp_template=drarario_asp_templates.template_id WHERE info_id=" & Val(target_page)
                     template_name = r.getResult(strSQL, Nothing)
                     r.close()
-                    If IsDBNull(template_name) Then
-                        r.commandText = "Select file_name from drarario_info INNER JOIN drarario_asp_templates ON drarario_info.asp_template=drarario_asp_templates.template_id WHERE default_page=1 and info_type=" & Val(info_type)
+                    If template_name = "" Then
+                        strSQL = "Select file_name from drarario_info INNER JOIN drarario_asp_templates ON drarario_info.asp_template=drarario_asp_templates.template_id WHERE default_page=1 and info_type=" & Val(info_type)
                         template_name = r.getResult(strSQL, Nothing)
                         r.close()
                     End If
