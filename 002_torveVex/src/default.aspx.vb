@@ -62,8 +62,10 @@ Public Class _default1
 	Sub PageState()
 		Try
 			last_username = Server.HtmlEncode(Request.Cookies("ManagerEmail").Value)
-			email.Text = last_username
-			remember.Checked = True
+			If Not IsPostBack Then
+				email.Text = last_username
+				remember.Checked = True
+			End If
 		Catch
 		End Try
 		If Request("mode") = "wrong" Then

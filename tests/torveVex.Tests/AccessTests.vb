@@ -48,6 +48,12 @@ Public Class AccessTests
         ' The refused login left no manager session: the admin gate sends an IC page to the login.
         Assert.EndsWith("/IC/default.aspx", host.Request("/IC/welcome.aspx").Location)
         Assert.Equal(0L, host.Scalar("select count(*) from drarario_current_managers"))
+        ' A remembered email fills the form; a submitted form keeps what the manager gave and left unticked.
+        host.Cookies.Add(New Cookie("ManagerEmail", "kept@example.com", "/", "127.0.0.1"))
+        Assert.Contains("checked=""checked""", host.Request(login).Body)
+        Dim unticked As String = host.PostBack(login, "email", "admin@example.com", "password", "wrong", "LGBTN.x", "1", "LGBTN.y", "1").Body
+        Assert.Contains("value=""admin@example.com""", unticked)
+        Assert.DoesNotContain("checked=""checked""", unticked)
     End Sub
 
     <Fact>
