@@ -20,11 +20,13 @@ Public Class iChangeGlobal
 #Region "PagesCache"
     Public Shared Property iChangePages(ByVal key As String) As String
         Set(ByVal value As String)
-            If Not _iChangePages.Contains(key) Then
-                _iChangePages.Add(key, value)
-            Else
-                _iChangePages.Item(key) = value
-            End If
+            SyncLock _iChangePages.SyncRoot
+                If Not _iChangePages.Contains(key) Then
+                    _iChangePages.Add(key, value)
+                Else
+                    _iChangePages.Item(key) = value
+                End If
+            End SyncLock
         End Set
         Get
             Return CType(_iChangePages.Item(key), String)
