@@ -52,6 +52,12 @@ Public Class PublicSiteTests
         Dim map As String = host.Request("/pages/home/1/1/5.aspx").Body
         Assert.Contains("<a href=""/pages/1/1/1.aspx"">Home</a>", map)
         Assert.Contains("<a href=""/pages/1/1/3.aspx"">Contact</a>", map)
+        ' A folder without a default page is listed with its pages.
+        host.Scalar("insert into drarario_info_type (type_id, info_type, parent_id, info_type_name, sort, site_id, language_id, asp_template) values (3, 2, 0, 'Archive', 2, 1, 1, 1);" &
+             "insert into drarario_info (info_id, site_id, language_id, info_type, sort, asp_template, publish, info_title) values (9, 1, 1, 2, 1, 1, 1, 'Old news')")
+        map = host.Request("/pages/home/1/1/5.aspx?folders=2").Body
+        Assert.Contains(">Archive</a>", map)
+        Assert.Contains("<a href=""/pages/1/2/9.aspx"">Old news</a>", map)
     End Sub
 
     <Fact>
@@ -86,6 +92,11 @@ Public Class PublicSiteEditorTests
             Assert.Contains("ID=""info_title@1""", page)
             Assert.Contains("initImage(1,'image1','page1.gif')", page)
             Assert.Contains("top.document.all(""current_info_id"").value=""1""", page)
+            ' A page whose template is gone shows in its folder's default page template.
+            host.Scalar("insert into drarario_info (info_id, site_id, language_id, info_type, sort, asp_template, publish, info_title, text1) values (10, 1, 1, 1, 9, 99, 1, 'Draft', '<p>Draft text</p>')")
+            Dim draft As SiteHost.Reply = host.Request("/pages/1/1/10.aspx")
+            Assert.Equal(200, draft.Status)
+            Assert.Contains("NAME=""text1@10""> <p>Draft text</p></span>", draft.Body)
         End Using
     End Sub
 End Class
