@@ -41,7 +41,7 @@ End Function
                 Dim slashPos As Integer = FilePath.LastIndexOf(".aspx")
                 Dim length As Integer = slashPos - dotPos
                 If UBound(arrTemp) > 2 Then
-                    info_type = arrTemp(3)
+                    info_type = arrTemp(UBound(arrTemp) - 1)
                 End If
                 target_page = FilePath.Substring(dotPos, length)
                 c.Items("info_id") = target_page
