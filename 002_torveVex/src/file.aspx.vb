@@ -46,7 +46,7 @@ Public Class file
             If upload_id = "" Then
                 Sql = "select file_name, upload_id,site_id,file_title,passwordSTR, folder_id ,owner_id from drarario_upload_manager where upload_id=0"
             Else
-                Sql = "select file_name, upload_id,site_id,file_title,passwordSTR, folder_id ,owner_id from drarario_upload_manager where upload_id=" & CLng(Val(upload_id)) & ""
+                Sql = "select file_name, upload_id,site_id,file_title,passwordSTR, folder_id ,owner_id from drarario_upload_manager where upload_id=" & CLng(Val(upload_id)) & " and site_id=" & Session("site_id")
             End If
 
             table.open(Sql, True, True)
@@ -71,7 +71,7 @@ Public Class file
         End If
         If Not IsDBNull(upload_id) And Not upload_id = "" Then
 
-            Sql = "select * from drarario_upload_manager where upload_id=" & CLng(Val(upload_id)) & ""
+            Sql = "select * from drarario_upload_manager where upload_id=" & CLng(Val(upload_id)) & " and site_id=" & Session("site_id")
             Dim readTable As New TaldaTo.Recordset
             readTable.open(Sql, False, False)
             file_name = Trim(readTable("file_name"))

@@ -34,7 +34,7 @@ Public Class files
         Dim table As New TaldaTo.Recordset
         Dim filesStr, filename
         If Request("mode") = "delete" Then
-            Sql = "select file_name from drarario_upload_manager where upload_id=" & CLng(Val(Request("upload_id")))
+            Sql = "select file_name from drarario_upload_manager where upload_id=" & CLng(Val(Request("upload_id"))) & " and site_id=" & Session("site_id")
             table.PrimaryKey = "upload_id"
             table.open(Sql, True, False)
             If Not table.eof Then

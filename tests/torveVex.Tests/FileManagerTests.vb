@@ -31,6 +31,7 @@ Public Class FileManagerTests
     <Fact>
     Public Sub FoldersAreCreatedMovedAndDeleted()
         Assert.Contains(">Alpha<", host.Request("/IC/upload_manager_folders.aspx?mode=new_folder&folder_name=Alpha").Body)
+        Assert.Contains(">R&amp;D<", host.Request("/IC/upload_manager_folders.aspx?mode=new_folder&folder_name=R%26D").Body)
         host.Request("/IC/upload_manager_folders.aspx?mode=new_folder&folder_name=Beta")
         Dim alpha = host.Scalar("select folder_id from drarario_upload_folders where folder_name='Alpha'")
         Dim beta = host.Scalar("select folder_id from drarario_upload_folders where folder_name='Beta'")
@@ -56,6 +57,19 @@ Public Class FileManagerTests
         host.Request("/IC/files.aspx?mode=delete&upload_id=" & id & "&folder_id=70")
         Assert.Equal(0L, host.Scalar("select count(*) from drarario_upload_manager where upload_id=" & id))
         Assert.False(IO.File.Exists(Path.Combine(host.Site, "SiteImages/list.gif")))
+    End Sub
+
+    <Fact>
+    Public Sub AnotherSitesFileRecordIsNeitherTakenOverNorDeleted()
+        IO.File.WriteAllText(Path.Combine(host.Site, "SiteImages/second.txt"), "second site")
+        host.Scalar("insert into drarario_upload_manager (file_name, file_title, site_id, owner_id, folder_id, passwordSTR) values ('second.txt', 'Second', 2, 2, 90, '')")
+        Dim other = CLng(host.Scalar("select upload_id from drarario_upload_manager where file_name='second.txt'"))
+        Dim mine = f.SaveFile(90, "Mine", "mine.txt", "", other.ToString())
+        Assert.NotEqual(other, mine)
+        Assert.Equal("Second|2|2|90", host.Scalar("select file_title || '|' || site_id || '|' || owner_id || '|' || folder_id from drarario_upload_manager where upload_id=" & other))
+        host.Request("/IC/files.aspx?mode=delete&upload_id=" & other & "&folder_id=90")
+        Assert.Equal(1L, host.Scalar("select count(*) from drarario_upload_manager where upload_id=" & other))
+        Assert.True(IO.File.Exists(Path.Combine(host.Site, "SiteImages/second.txt")))
     End Sub
 
     <Fact>

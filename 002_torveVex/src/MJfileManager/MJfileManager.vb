@@ -100,7 +100,7 @@ Public Class TreeView
         "<td class=""lineBG""></td><td height=""0"" class=""lineBG"" colspan=""2""> "
         output = output.Replace("#functionSTR#", functionSTR)
         output = output.Replace("#folder_id#", folder_id)
-        output = output.Replace("#folder_name#", folder_name)
+        output = output.Replace("#folder_name#", HttpUtility.HtmlEncode(CStr(folder_name & "")))
         output = output.Replace("#IMG#", children_status)
         output = output.Replace("#Xdisplay#", display)
         output = output.Replace("#Xclass#", SELclass)
