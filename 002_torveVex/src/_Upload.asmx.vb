@@ -83,7 +83,7 @@ Imports System.ComponentModel
 		rs.open(sql, False, False)
 		
 		Do While Not rs.eof
-			str = str & "<folder folder_id=""" & rs("folder_id") & """ name=""" & rs("folder_name") & """>"
+			str = str & "<folder folder_id=""" & rs("folder_id") & """ name=""" & System.Security.SecurityElement.Escape(CStr(rs("folder_name") & "")) & """>"
 			str = str & getFolderNode(rs("folder_id"))
 			str = str & "</folder>"
 			
@@ -116,6 +116,8 @@ Imports System.ComponentModel
 			
 			
 			saveName = Path.GetFileName(filename)
+			'the server runs files of these types (and reads a folder's .config) from the web-served images folder
+			If Array.IndexOf(New String() {".aspx", ".asmx", ".ashx", ".rem", ".soap", ".svc", ".xoml", ".xamlx", ".asp", ".asa", ".config"}, LCase(Path.GetExtension(saveName.TrimEnd("."c, " "c)))) >= 0 Then Return "File type not allowed"
 			saveName = AvailableFileName(imagesDir, saveName)
 			If Not Directory.Exists(imagesDir) Then
 				Directory.CreateDirectory(imagesDir)

@@ -120,6 +120,7 @@ Imports System.ComponentModel
 			rs.update(True)
 
 			SerialNumber = rs.returnValue
+			AddSearchResults = SerialNumber
 			
 			rs.close()
 			rs = Nothing

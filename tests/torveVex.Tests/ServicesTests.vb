@@ -43,8 +43,8 @@ Public Class ServicesTests
 
     <Fact>
     Public Sub FoldersTreeAndNewFolderAnswerTheFoldersAsXmlAndBothServicesGiveWsdl()
-        host.Scalar("insert into drarario_materials_folders (folder_id, folder_name, parent_id, site_id) values (1, 'Photos', 0, 1), (2, 'Logos', 1, 1), (3, 'Misc', 0, 1)")
-        Dim tree As String = "<root><folder folder_id=""1"" name=""Photos""><folder folder_id=""2"" name=""Logos""></folder></folder><folder folder_id=""3"" name=""Misc""></folder></root>"
+        host.Scalar("insert into drarario_materials_folders (folder_id, folder_name, parent_id, site_id) values (1, 'Photos', 0, 1), (2, 'Logos', 1, 1), (3, 'Misc', 0, 1), (4, 'R&D', 3, 1)")
+        Dim tree As String = "<root><folder folder_id=""1"" name=""Photos""><folder folder_id=""2"" name=""Logos""></folder></folder><folder folder_id=""3"" name=""Misc""><folder folder_id=""4"" name=""R&amp;D""></folder></folder></root>"
         Assert.Equal(tree, Soap("_Upload.asmx", "foldersTree", ""))
         Assert.Equal(tree, Soap("_Upload.asmx", "NewFolder", ""))
         Assert.Contains("<s:element name=""SaveImage"">", host.Request("/_Upload.asmx?WSDL").Body)
@@ -62,7 +62,9 @@ Public Class ServicesTests
         Assert.Null(Soap("_Upload.asmx", "SaveImage", params & Admin & "<folder_id>2</folder_id>"))
         Assert.Null(Soap("_Upload.asmx", "SaveImage", params & Admin & "<folder_id>2</folder_id>"))
         Assert.Equal("Invalid email or password", Soap("_Upload.asmx", "SaveImage", params & "<email>admin@example.com</email><password>wrong</password><folder_id>2</folder_id>"))
+        Assert.Equal("File type not allowed", Soap("_Upload.asmx", "SaveImage", "<imgdata>" & Convert.ToBase64String(Encoding.UTF8.GetBytes("notes")) & "</imgdata><filename>notes.aspx</filename>" & Admin & "<folder_id>2</folder_id>"))
         Dim images As String = Path.Combine(host.Site, "SiteImages")
+        Assert.False(File.Exists(Path.Combine(images, "notes.aspx")))
         Assert.Equal(gif, File.ReadAllBytes(Path.Combine(images, "logo[1].gif")))
         Using thumb As Image = Image.FromFile(Path.Combine(images, "thumbs", "logo[1].gif"))
             Assert.Equal(New Size(60, 40), thumb.Size)
@@ -74,14 +76,15 @@ Public Class ServicesTests
     <Fact>
     Public Sub AddSearchResultsStoresPagesOfASiteWithSnapshotsAndRefusesAWrongPassword()
         Dim site As String = "http://127.0.0.1:" & host.Port
-        Soap("getData.asmx", "AddSearchResults", "<content>Home</content><url>" & site & "/mainpage.aspx</url><keywords>home</keywords>" & Admin)
+        Dim serial As String = Soap("getData.asmx", "AddSearchResults", "<content>Home</content><url>" & site & "/mainpage.aspx</url><keywords>home</keywords>" & Admin)
         Soap("getData.asmx", "AddSearchResults", "<content>About</content><url>" & site & "/pages/home/1/1/2.aspx</url><keywords>about</keywords>" & Admin)
         Soap("getData.asmx", "AddSearchResults", "<content>About us</content><url>" & site & "/pages/home/1/1/2.aspx</url><keywords>us</keywords>" & Admin)
         Assert.Equal("False", Soap("getData.asmx", "AddSearchResults", "<content>X</content><url>" & site & "/x.aspx</url><keywords></keywords><email>admin@example.com</email><password>wrong</password>"))
         Assert.Equal("127.0.0.1:" & host.Port, host.Scalar("select group_concat(domainName) from drarario_km_sites"))
         Assert.Equal(site & "/mainpage.aspx|Home|home|1;" & site & "/pages/home/1/1/2.aspx|About us|us|1",
                      host.Scalar("select group_concat(url || '|' || content || '|' || keywords || '|' || site_id, ';') from (select * from drarario_km_results order by serial)"))
-        Dim snapshot As String = File.ReadAllText(Path.Combine(host.Site, "mht", host.Scalar("select serial from drarario_km_results where content = 'Home'") & ".mht"))
+        Assert.Equal(host.Scalar("select serial from drarario_km_results where content = 'Home'").ToString(), serial)
+        Dim snapshot As String = File.ReadAllText(Path.Combine(host.Site, "mht", serial & ".mht"))
         Assert.Contains("Content-Location: " & site & "/mainpage.aspx" & vbCrLf & vbCrLf & "<html>", snapshot)
         Assert.Contains("<p>Welcome to the demo site.</p>", snapshot)
         Dim part As String = "Content-Type: image/gif" & vbCrLf & "Content-Transfer-Encoding: base64" & vbCrLf & "Content-Location: " & site & "/SiteImages/page1.gif" & vbCrLf & vbCrLf
