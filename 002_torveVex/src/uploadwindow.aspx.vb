@@ -97,10 +97,16 @@ Public Class uploadwindow
         rs.open(sql, False, False)
         Dim filectrl
         Dim i
+        Dim refused As String = ""
 
         For i = 0 To 9
             filectrl = Me.Page.FindControl("File" & i)
             Dim fileName As String = filectrl.PostedFile.FileName
+            'the server runs files of these types (and reads a folder's .config) from the web-served images folder
+            If Array.IndexOf(New String() {".aspx", ".asmx", ".ashx", ".rem", ".soap", ".svc", ".xoml", ".xamlx", ".asp", ".asa", ".config"}, LCase(Path.GetExtension(fileName.TrimEnd("."c, " "c)))) >= 0 Then
+                refused &= "<script>alert('" & HttpUtility.JavaScriptStringEncode(Path.GetFileName(fileName)) & ": this file type cannot be uploaded');</script>"
+                fileName = ""
+            End If
             If fileName <> "" Then
 
                 fileName = Path.GetFileName(fileName)
@@ -141,7 +147,7 @@ Public Class uploadwindow
         rs = Nothing
 
         'paint the gallery with the new material
-        lblUploadResult.Text = "<script> top.Image_bank.imagesPanel.document.location.href=top.Image_bank.imagesPanel.document.location.href;</script>"
+        lblUploadResult.Text = refused & "<script> top.Image_bank.imagesPanel.document.location.href=top.Image_bank.imagesPanel.document.location.href;</script>"
     End Sub
 
 End Class

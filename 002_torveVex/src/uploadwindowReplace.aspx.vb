@@ -117,7 +117,7 @@ Public Class uploadwindowReplace
             newBitmap.Dispose()
         End If
 
-        lblUploadResult.Text = " <script language=javaScript>parent.Image_bank.imagesPanel.document.location.href=parent.Image_bank.imagesPanel.document.location.href;document.location.href=""image_properties_S.aspx?material_id=" & id & """;</script>"
+        lblUploadResult.Text = " <script language=javaScript>parent.Image_bank.imagesPanel.document.location.href=parent.Image_bank.imagesPanel.document.location.href;document.location.href=""image_properties_S.aspx?material_id=" & CLng(Val(id)) & """;</script>"
 
     End Sub
 

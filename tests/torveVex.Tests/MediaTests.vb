@@ -209,4 +209,13 @@ Public Class MediaTests
         Assert.DoesNotContain("FF0000", list)
         Assert.Contains("deleteColor('", list)
     End Sub
+
+    <Fact>
+    Public Sub AServerPageIsNotSavedInTheImagesFolder()
+        Dim folder As Integer = NewFolder("Pages")
+        Dim result As String = UploadImages(folder, "notes.aspx", Encoding.UTF8.GetBytes("notes"), "pic.png", MakeImage(8, 8, Color.Red))
+        Assert.Contains("notes.aspx: this file type cannot be uploaded", result)
+        Assert.False(File.Exists(Path.Combine(host.Site, "SiteImages", "notes.aspx")))
+        Assert.Equal("pic.png", host.Scalar("select group_concat(file_name) from drarario_editor_materials where folder_id=" & folder))
+    End Sub
 End Class
