@@ -13,6 +13,8 @@ Public Class ftp
 
     Private moImpersonationContext As WindowsImpersonationContext
 
+    Private Declare Auto Function CloseHandle Lib "kernel32.dll" (ByVal handle As IntPtr) As Boolean
+
 #Region " Web Form Designer Generated Code "
 
     'This call is required by the Web Form Designer.
@@ -51,11 +53,13 @@ Public Class ftp
             End If
 
             returnValue = DuplicateToken(tokenHandle, 2, dupeTokenHandle)
+            CloseHandle(tokenHandle)
 
             If returnValue = 0 Then
                 Return False
             End If
             Dim newId As New WindowsIdentity(dupeTokenHandle)
+            CloseHandle(dupeTokenHandle)
             moImpersonationContext = newId.Impersonate()
 
             If (moImpersonationContext Is Nothing) Then
@@ -115,6 +119,10 @@ Public Class ftp
 
     End Function
 
+
+    Private Sub Page_Unload(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Unload
+        If Not moImpersonationContext Is Nothing Then moImpersonationContext.Undo()
+    End Sub
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Put user code to initialize the page here
@@ -190,15 +198,16 @@ Public Class ftp
                 IsInsideFolder(Server.MapPath(Application("approot") & "/"), Server.MapPath(Application("approot") & "/" & target) + "\" + filename) Then
                 ftp2.ChangeDirectory(target)
                 Response.Write("<script> obj=parent.document.getElementById(""filename"");" & vbCrLf)
-                Response.Write("obj.value=obj.value +'" & target & "/" & filename & "\r\n';" & vbCrLf)
+                Response.Write("obj.value=obj.value +'" & HttpUtility.JavaScriptStringEncode(target & "/" & filename) & "\r\n';" & vbCrLf)
                 If Retries > 1 Then
-                    Response.Write(" obj.value=obj.value +'" & filename & " Retry #" & CInt(Retries) & "\r\n';" & vbCrLf)
+                    Response.Write(" obj.value=obj.value +'" & HttpUtility.JavaScriptStringEncode(filename) & " Retry #" & CInt(Retries) & "\r\n';" & vbCrLf)
                 End If
                 Response.Write(" </script> ")
                 Response.Flush()
                 If Not IO.Directory.Exists(Server.MapPath(Application("approot") & "/" & target)) Then
                     IO.Directory.CreateDirectory(Server.MapPath(Application("approot") & "/" & target))
                 End If
+                Do
                 Try
                     ftp2.DownloadFile(filename, Server.MapPath(Application("approot") & "/" & target) + "\" + filename, False)
                     Retries = 1
@@ -211,8 +220,10 @@ Public Class ftp
 
                     Else
                         completed = False
+                        Response.Write("<script> obj.value=obj.value +'" & HttpUtility.JavaScriptStringEncode(filename) & " could not be downloaded\r\n';</script>" & vbCrLf)
                     End If
                 End Try
+                Loop While Retries > 1 And completed
             End If
             ftp2.CloseConnection()
             LastFileIndex = i

@@ -51,6 +51,16 @@ Public Class AutoUpdateTests
     Public Sub AFailedTransferLetsTheWizardGoOn()
         Dim page = Ftp("\gone.txt^" & Now.ToString(New Globalization.CultureInfo("en-US")))
         Assert.Contains("parent.getFile();", page)
+        Assert.Contains("'gone.txt could not be downloaded\r\n'", page)
         Assert.False(IO.File.Exists(Path.Combine(host.Site, "gone.txt")))
+    End Sub
+
+    <Fact>
+    Public Sub AFileNameWithAnApostropheIsShownInTheWizardsList()
+        Put(Path.Combine(host.Served, "team's.txt"), "server", Now)
+        Dim page = Ftp("\team's.txt^" & Now.ToString(New Globalization.CultureInfo("en-US")))
+        IO.File.Delete(Path.Combine(host.Served, "team's.txt")) ' the other test lists the whole update folder
+        Assert.Contains("obj.value=obj.value +'/team\u0027s.txt\r\n';", page)
+        Assert.Equal("server", IO.File.ReadAllText(Path.Combine(host.Site, "team's.txt")))
     End Sub
 End Class
