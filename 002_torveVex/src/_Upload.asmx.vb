@@ -109,8 +109,8 @@ Imports System.ComponentModel
 			Dim physicalName As String
 			Dim thumbnailName As String
 			
-			imagesDir = Server.MapPath(ConfigurationSettings.AppSettings("approot") & "/" & ConfigurationSettings.AppSettings("images_folder"))
-			thumbsDir = Server.MapPath(ConfigurationSettings.AppSettings("approot") & "/" & ConfigurationSettings.AppSettings("thumbs_folder"))
+			imagesDir = Server.MapPath(ConfigurationSettings.AppSettings("images_folder"))
+			thumbsDir = Server.MapPath(ConfigurationSettings.AppSettings("thumbs_folder"))
 			
 			Dim saveName As String
 			

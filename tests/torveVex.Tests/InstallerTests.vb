@@ -41,6 +41,14 @@ Public Class InstallerTests
             Assert.Contains("<title>Demo Site - Home</title>", main)
             Assert.Contains("src='/cms/SiteImages/page1.gif'", main)
             Assert.Equal("image/gif", host.Request("/cms/SiteImages/page1.gif").ContentType)
+            ' the image service saves into the folder the settings name (they hold the AppRoot already)
+            Using client As New Net.WebClient()
+                client.Headers("Content-Type") = "text/xml; charset=utf-8"
+                client.Headers("SOAPAction") = """http://services.example/SaveImage"""
+                client.UploadString("http://127.0.0.1:" & host.Port & "/cms/_Upload.asmx", "<?xml version=""1.0"" encoding=""utf-8""?><soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body><SaveImage xmlns=""http://services.example""><imgdata>" &
+                    Convert.ToBase64String(File.ReadAllBytes(Path.Combine(host.Site, "SiteImages/page1.gif"))) & "</imgdata><filename>sent.gif</filename><email>admin@example.com</email><password>admin</password><folder_id>0</folder_id></SaveImage></soap:Body></soap:Envelope>")
+            End Using
+            Assert.True(File.Exists(Path.Combine(host.Site, "SiteImages/sent.gif")) AndAlso File.Exists(Path.Combine(host.Site, "SiteImages/thumbs/sent.gif")))
         End Using
     End Sub
 End Class
