@@ -38,7 +38,7 @@ Public Class applyText
         Dim fColor As String = Request("XfontColor")
         Dim fBgColor As String = Request("XfontBGColor")
         Dim fName As String = Request("XfontName")
-        OEpage.applyText(ORGSTR, topY, leftX, fontSize, fName, fColor, fBgColor)
+        OEpage.applyText(ORGSTR, leftX, topY, fontSize, fName, fColor, fBgColor)
         If saveMode = "true" Then
             Response.Redirect("SavePhoto.aspx?material_id=" & Request("material_id"))
         Else

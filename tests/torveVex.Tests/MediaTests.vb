@@ -154,9 +154,10 @@ Public Class MediaTests
         host.Request("/IC/CropPhoto.aspx" & q & "&properties=10px;10px;30px;10px")
         Assert.Contains("10 x 10", host.Request("/IC/photo.aspx" & q).Body)
         Dim font As String = Regex.Match(host.Request("/IC/PhotoActions.aspx").Body, "fontName""[^>]*>\s*<option[^>]*value=""([^""]*)""").Groups(1).Value
-        host.Request("/IC/applyText.aspx" & q & "&ORGSTR=I&top=0px&left=0px&XFontSize=8&XfontColor=FFFFFF&XfontBGColor=FF0000&XfontName=" & Uri.EscapeDataString(font))
+        host.Request("/IC/applyText.aspx" & q & "&ORGSTR=I&top=0px&left=4px&XFontSize=8&XfontColor=FFFFFF&XfontBGColor=FF0000&XfontName=" & Uri.EscapeDataString(font))
         Using b = Img("temp/edit_3.png")
-            Assert.Equal(255, b.GetPixel(0, 9).R)
+            Assert.Equal(255, b.GetPixel(5, 9).R)
+            Assert.NotEqual(255, b.GetPixel(0, 9).R)
         End Using
         host.Request("/IC/history.aspx" & q & "&move=-1")
         Assert.Contains("/temp/edit_2.png", host.Request("/IC/photo.aspx" & q).Body)

@@ -556,7 +556,7 @@ Public Class mediaClassEdit
 		' The width is two thirds of fontSize per character of the longest line. "Hello" at size 30
 		' gives 150 - 50 = 100.
 		Dim rectWidth As Integer = (fontSize * length) - ((length * fontSize) / 3)
-		Dim rect As New RectangleF(top, left, rectWidth, rectHeight)
+		Dim rect As New RectangleF(left, top, rectWidth, rectHeight)
 
 		Dim rectFill As RectangleF = rect
 
@@ -573,7 +573,7 @@ Public Class mediaClassEdit
 
 		Dim fontObj As New Font(fontName, fontSize, FontStyle.Regular, GraphicsUnit.Pixel)
 		Dim brush As New SolidBrush(myNewColor)
-		myTempLayer.DrawString(Text, fontObj, brush, top, left)
+		myTempLayer.DrawString(Text, fontObj, brush, left, top)
 
 
 		context.Session("PhotoWorkStage") = context.Session("PhotoWorkStage") + 1
