@@ -69,6 +69,7 @@ Public Class mailing_lists
 
 		sql = "SELECT drarario_mailing_lists.date_entered, drarario_mailing_lists.list_id, list_name "
 		sql &= " FROM drarario_mailing_lists  "
+		sql &= " where site_id=" & Session("site_id")
 		sql &= " order by list_name"
 
 		If Request.Item("page_size") <> "" Then

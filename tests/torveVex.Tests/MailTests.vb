@@ -111,6 +111,9 @@ Public Class MailTests
         SiteHost.Sql(Path.Combine(host.Site, "application_data/db.mdb"), "insert into drarario_mail_subscriptions (email, name, list_id, site_id) values ('far@example.com', 'Far', ?, 2)", other)
         Dim far = host.Scalar("select max(subscription_id) from drarario_mail_subscriptions")
         Dim own = m.NewList("Own site")
+        Dim lists = host.Request("/IC/mailing_lists.aspx?page_size=100").Body
+        Assert.Contains("Own site", lists)
+        Assert.DoesNotContain("Other site", lists)
         Assert.DoesNotContain("far@example.com", host.Request("/IC/reciepients.aspx?list_id=" & other).Body)
         Assert.DoesNotContain("far@example.com", host.Request("/IC/reciepient_information_inner.aspx?subscription_id=" & far).Body)
         host.Request("/IC/reciepient_information_inner.aspx", "validate=1&subscription_id=" & far & "&email=near%40example.com&name=Near&list_idOBJ=" & own)
