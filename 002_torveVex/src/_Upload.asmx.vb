@@ -116,8 +116,7 @@ Imports System.ComponentModel
 			
 			
 			saveName = Path.GetFileName(filename)
-			'the server runs files of these types (and reads a folder's .config) from the web-served images folder
-			If Array.IndexOf(New String() {".aspx", ".asmx", ".ashx", ".rem", ".soap", ".svc", ".xoml", ".xamlx", ".asp", ".asa", ".config"}, LCase(Path.GetExtension(saveName.TrimEnd("."c, " "c)))) >= 0 Then Return "File type not allowed"
+			If ServerRunsFile(saveName) Then Return "File type not allowed"
 			saveName = AvailableFileName(imagesDir, saveName)
 			If Not Directory.Exists(imagesDir) Then
 				Directory.CreateDirectory(imagesDir)
@@ -202,6 +201,11 @@ Imports System.ComponentModel
 		
 		
 		
+	End Function
+	
+	'the server runs files of these types (and reads a folder's .config) from the web-served images folder
+	Public Shared Function ServerRunsFile(ByVal fileName As String) As Boolean
+		Return Array.IndexOf(New String() {".aspx", ".asmx", ".ashx", ".rem", ".soap", ".svc", ".xoml", ".xamlx", ".asp", ".asa", ".config"}, LCase(Path.GetExtension(fileName.TrimEnd("."c, " "c)))) >= 0
 	End Function
 	
 	Public Function AvailableFileName(ByVal pstrPath, ByVal pstrFileName) As String

@@ -102,8 +102,7 @@ Public Class uploadwindow
         For i = 0 To 9
             filectrl = Me.Page.FindControl("File" & i)
             Dim fileName As String = filectrl.PostedFile.FileName
-            'the server runs files of these types (and reads a folder's .config) from the web-served images folder
-            If Array.IndexOf(New String() {".aspx", ".asmx", ".ashx", ".rem", ".soap", ".svc", ".xoml", ".xamlx", ".asp", ".asa", ".config"}, LCase(Path.GetExtension(fileName.TrimEnd("."c, " "c)))) >= 0 Then
+            If upload.ServerRunsFile(fileName) Then
                 refused &= "<script>alert('" & HttpUtility.JavaScriptStringEncode(Path.GetFileName(fileName)) & ": this file type cannot be uploaded');</script>"
                 fileName = ""
             End If
