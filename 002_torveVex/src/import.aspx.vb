@@ -28,7 +28,7 @@ Public Class import
 		thefile = Request.Item("importFile")
 
 
-		If Request.Item("validate") = "1" And Request.Item("list_id") <> "" AndAlso MJmail.IDE.Run("select count(*) from drarario_mailing_lists where list_id=? and site_id=?", Val(list_id), Session("site_id")) > 0 Then
+		If Request.Item("validate") = "1" And Request.Item("list_id") <> "" AndAlso MJmail.IDE.SiteList(Val(list_id)) Then
 			Dim emailInRow
 			Dim lst_data() As String = Split(thefile, vbNewLine)
 			Dim row

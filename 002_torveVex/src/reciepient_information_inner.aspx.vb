@@ -35,7 +35,7 @@ Public Class recipient_information_inside
 
 		Dim create As Boolean
 
-		If Request.Item("validate") = "1" AndAlso MJmail.IDE.Run("select count(*) from drarario_mailing_lists where list_id=? and site_id=?", Val(Request.Item("list_idOBJ")), Session("site_id")) > 0 Then
+		If Request.Item("validate") = "1" AndAlso MJmail.IDE.SiteList(Val(Request.Item("list_idOBJ"))) Then
 			email = Request.Item("email")
 
 			list_id = CInt(Request.Item("list_idOBJ"))

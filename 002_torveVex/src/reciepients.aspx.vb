@@ -68,7 +68,7 @@ Public Class reciepients
 			sql &= " order by drarario_mail_subscriptions.list_id"
 
 		Else
-			If MJmail.IDE.Run("select count(*) from drarario_mailing_lists where list_id=? and site_id=?", list_by_list_id, Session("site_id")) = 0 Then list_by_list_id = 0
+			If Not MJmail.IDE.SiteList(list_by_list_id) Then list_by_list_id = 0
 			sql = "SELECT distinct name, active_date, list_name,drarario_mail_subscriptions.email, drarario_mail_subscriptions.list_id, subscription_id"
 			sql &= " FROM drarario_mail_subscriptions "
 			sql &= " INNER JOIN drarario_mailing_lists on drarario_mail_subscriptions.list_id=drarario_mailing_lists.list_id "

@@ -151,7 +151,7 @@ Public Class send2
             rs.close()
         End If
 
-        If MJmail.IDE.Run("select count(*) from drarario_mailing_lists where list_id=? and site_id=?", list_id, Session("site_id")) = 0 Then list_id = 0
+        If Not MJmail.IDE.SiteList(list_id) Then list_id = 0
         sql = "SELECT subscription_id , email"
         sql = sql & " FROM drarario_mail_subscriptions "
         sql = sql & " where list_id=" & list_id & " order by subscription_id"

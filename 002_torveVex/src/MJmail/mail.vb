@@ -240,6 +240,11 @@ Namespace MJmail
                 conn.Close()
             End Try
         End Function
+
+        ' Purpose: tells whether a mailing list is one of the session site's
+        Public Shared Function SiteList(ByVal list_id As Object) As Boolean
+            Return Run("select count(*) from drarario_mailing_lists where list_id=? and site_id=?", list_id, HttpContext.Current.Session("site_id")) > 0
+        End Function
     End Class
 
     '========================================================================================================
