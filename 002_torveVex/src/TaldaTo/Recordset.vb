@@ -572,12 +572,6 @@ Namespace TaldaTo
             'what is the table name
             Dim TableStr As Object = _commandText
             Dim StartPosNo, EndPosNo As Object
-            StartPosNo = InStr(_commandText, "where", CompareMethod.Text)
-            EndPosNo = InStr(_commandText, "order by", CompareMethod.Text)
-            If EndPosNo = 0 Then EndPosNo = Len(_commandText) + 1
-            If StartPosNo > 0 Then
-                TableStr = Mid(_commandText, CInt(StartPosNo), (EndPosNo - StartPosNo))
-            End If
 
             Dim keyValue As Object = Me.dataRows(_PrimaryKey)
             If keyValue Is Nothing Then keyValue = DBNull.Value
