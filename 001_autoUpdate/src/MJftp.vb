@@ -1,5 +1,5 @@
-' FTP client of the update wizard (written from its callers, ftp.aspx.vb and getUpdates.aspx.vb): one logged-in
-' control connection to host:port whose folders are taken relative to remotePath; transfers in binary, passive (EPSV).
+' FTP client of the update wizard: one logged-in control connection to host:port whose folders are taken relative
+' to remotePath; transfers in binary, passive (EPSV).
 ' Any FTP error reply or broken transfer throws IO.IOException.
 Public Class MJftp
     Private ReadOnly host As String
@@ -72,7 +72,7 @@ Public Class MJftp
         Return Split(list, vbCrLf)
     End Function
 
-    ' Saves the current folder's file remoteName as localFullPath. The flag's meaning is unknown (no caller tells); unused.
+    ' Saves the current folder's file remoteName as localFullPath. The flag is not used.
     Public Sub DownloadFile(ByVal remoteName As String, ByVal localFullPath As String, ByVal flag As Boolean)
         Using data = Open("RETR " & remoteName), file As New IO.FileStream(localFullPath, IO.FileMode.Create)
             data.GetStream().CopyTo(file)

@@ -84,36 +84,36 @@ Public Class ftp
 
     Function getFolder(ByVal folderPath As String, ByVal trailfolder As String)
 
-        Dim f1() As String
+        Dim subfolders() As String
         Dim fl1
         Dim tmp_filename As String
         Dim i As Integer
         Dim fl() As String
-        Dim l
-        Dim RootFolder1 As MJftp
+        Dim fields
+        Dim mirror As MJftp
 
-        RootFolder1 = New MJftp("203.0.113.10", folderPath, "mirroruser", "<FTP_MIRROR_PASSWORD>", 21)
+        mirror = New MJftp("203.0.113.10", folderPath, "mirroruser", "<FTP_MIRROR_PASSWORD>", 21)
 
-        ReDim f1(-1)
-        fl = RootFolder1.GetFileList("*.*")
+        ReDim subfolders(-1)
+        fl = mirror.GetFileList("*.*")
         For i = 0 To fl.Length - 2
             If (InStr(fl(i), "<DIR>", CompareMethod.Text) = 0) Then
-                l = Split(fl(i), " ", -1, CompareMethod.Binary)
-                If l.length > 0 Then tmp_filename = Trim(l(1))
+                fields = Split(fl(i), " ", -1, CompareMethod.Binary)
+                If fields.length > 0 Then tmp_filename = Trim(fields(1))
                 Response.Write("Saving file..." & tmp_filename & "<BR>")
                 Response.Flush()
-                RootFolder1.DownloadFile(tmp_filename, Server.MapPath(trailfolder & "/" & tmp_filename), True)
+                mirror.DownloadFile(tmp_filename, Server.MapPath(trailfolder & "/" & tmp_filename), True)
             Else
-                l = Split(fl(i), "<DIR>", -1, CompareMethod.Binary)
-                If l.length > 0 Then tmp_filename = Trim(l(1))
-                ReDim Preserve f1(f1.GetUpperBound(0) + 1)
-                If Len(tmp_filename) > 0 Then f1(f1.GetUpperBound(0)) = tmp_filename
+                fields = Split(fl(i), "<DIR>", -1, CompareMethod.Binary)
+                If fields.length > 0 Then tmp_filename = Trim(fields(1))
+                ReDim Preserve subfolders(subfolders.GetUpperBound(0) + 1)
+                If Len(tmp_filename) > 0 Then subfolders(subfolders.GetUpperBound(0)) = tmp_filename
             End If
         Next
-        For i = 0 To f1.GetUpperBound(0)
-            Response.Write("Getting folder content...." & i & " **** " & trailfolder & folderPath & "/" & f1(i) & "<BR>")
+        For i = 0 To subfolders.GetUpperBound(0)
+            Response.Write("Getting folder content...." & i & " **** " & trailfolder & folderPath & "/" & subfolders(i) & "<BR>")
             Response.Flush()
-            getFolder(folderPath & "/" & f1(i), trailfolder & "/" & f1(i))
+            getFolder(folderPath & "/" & subfolders(i), trailfolder & "/" & subfolders(i))
         Next
         Return fl1
 
@@ -127,12 +127,10 @@ Public Class ftp
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Put user code to initialize the page here
 
-        Dim ftpUser1 As MJftp
-        Server.ScriptTimeout = "99999"
+        Server.ScriptTimeout = 99999
         Dim auth As Boolean = ImpersonateUser(Application("ftp_user"), ".", Application("ftp_passowrd"))
 
-        Dim ftp2 As MJftp
-        Dim toret
+        Dim updateServer As MJftp
 
 
         Dim RootFolder As String
@@ -141,16 +139,11 @@ Public Class ftp
         Dim target_folder As String
         Dim target As String
         Dim fl As String
-        Dim dt As String
-        Dim tmp As String
         Dim up As New autoUpdate.il.co.drarario.au.au
-        Dim t4 As System.Collections.ArrayList
         Dim Retries As Int32
-        Dim lst()
-        Dim a1()
         Dim filename As String
         Dim i As Integer
-        Dim cnt
+        Dim fileParts
         Dim targetFileDate As Date
         Dim sourceFileDate As Date
         Dim completed As Boolean
@@ -173,13 +166,13 @@ Public Class ftp
 
         If fl <> "" Then
             progress_counter += download_percent
-            ftp2 = New MJftp(Application("ftpserver"), target_folder, Application("ftp_user"), Application("ftp_passowrd"), Application("ftpserverport"))
-            cnt = Split(fl, "^")
-            sourceFileDate = Date.Parse(cnt(1), New System.Globalization.CultureInfo("en-US", True), Globalization.DateTimeStyles.NoCurrentDateDefault)
-            Dim pr
-            pr = Split(cnt(0), "\", -1, CompareMethod.Text)
-            filename = pr(UBound(pr))
-            target = Left(cnt(0), Len(cnt(0)) - Len(filename))
+            updateServer = New MJftp(Application("ftpserver"), target_folder, Application("ftp_user"), Application("ftp_passowrd"), Application("ftpserverport"))
+            fileParts = Split(fl, "^")
+            sourceFileDate = Date.Parse(fileParts(1), New System.Globalization.CultureInfo("en-US", True), Globalization.DateTimeStyles.NoCurrentDateDefault)
+            Dim pathParts
+            pathParts = Split(fileParts(0), "\", -1, CompareMethod.Text)
+            filename = pathParts(UBound(pathParts))
+            target = Left(fileParts(0), Len(fileParts(0)) - Len(filename))
             target = Replace(target, "\", "/", 1, -1, CompareMethod.Binary)
             If target = "/" Then
                 target = ""
@@ -196,11 +189,11 @@ Public Class ftp
 
             If DateDiff(DateInterval.Hour, targetFileDate, sourceFileDate) > 0 AndAlso _
                 IsInsideFolder(Server.MapPath(Application("approot") & "/"), Server.MapPath(Application("approot") & "/" & target) + "\" + filename) Then
-                ftp2.ChangeDirectory(target)
+                updateServer.ChangeDirectory(target)
                 Response.Write("<script> obj=parent.document.getElementById(""filename"");" & vbCrLf)
                 Response.Write("obj.value=obj.value +'" & HttpUtility.JavaScriptStringEncode(target & "/" & filename) & "\r\n';" & vbCrLf)
                 If Retries > 1 Then
-                    Response.Write(" obj.value=obj.value +'" & HttpUtility.JavaScriptStringEncode(filename) & " Retry #" & CInt(Retries) & "\r\n';" & vbCrLf)
+                    Response.Write(" obj.value=obj.value +'" & HttpUtility.JavaScriptStringEncode(filename) & " Retry #" & Retries & "\r\n';" & vbCrLf)
                 End If
                 Response.Write(" </script> ")
                 Response.Flush()
@@ -209,7 +202,7 @@ Public Class ftp
                 End If
                 Do
                 Try
-                    ftp2.DownloadFile(filename, Server.MapPath(Application("approot") & "/" & target) + "\" + filename, False)
+                    updateServer.DownloadFile(filename, Server.MapPath(Application("approot") & "/" & target) + "\" + filename, False)
                     Retries = 1
                 Catch e1 As IO.IOException
 
@@ -225,7 +218,7 @@ Public Class ftp
                 End Try
                 Loop While Retries > 1 And completed
             End If
-            ftp2.CloseConnection()
+            updateServer.CloseConnection()
             LastFileIndex = i
 
             Session("LastFileIndex") = LastFileIndex
