@@ -36,7 +36,7 @@ Namespace MJIDE
             Dim strDISPLAY As String
             Dim info_type, info_type_name, sort
             Dim RS, RS2 As TaldaTo.Recordset
-            Dim strFullInfoName, strShortInfoName, strExec, strClick As String
+            Dim strFileClick, strSelectPage, strEditName, strLink As String
             Dim sb As New System.Text.StringBuilder
             Dim RS0 As TaldaTo.Recordset
             Dim SQL As String
@@ -141,12 +141,12 @@ Namespace MJIDE
                     sb.Append("<input name=""info_id_sort_" & rs("info_id") & """ type=""text"" class=""SmallControlWithBorder"" value=""" & rs("sort") & """ size=""3"">")
                 End If
 
-                strClick = "/" & rs("language_id") & "/" & rs("info_type") & "/" & rs("info_id") & ".aspx"
-                strFullInfoName = "fileClick('" & strClick & "' ," & rs("info_id") & "," & rs("info_type") & "," & counter & ");"""
-                strShortInfoName = "selectPage('" & strClick & "' ," & rs("info_id") & "," & counter & ");  "
-                strExec = "EditInfoName(" & rs("info_id") & "," & counter & ");"
+                strLink = "/" & rs("language_id") & "/" & rs("info_type") & "/" & rs("info_id") & ".aspx"
+                strFileClick = "fileClick('" & strLink & "' ," & rs("info_id") & "," & rs("info_type") & "," & counter & ");"""
+                strSelectPage = "selectPage('" & strLink & "' ," & rs("info_id") & "," & counter & ");  "
+                strEditName = "EditInfoName(" & rs("info_id") & "," & counter & ");"
 
-                sb.Append(" <SPAN style=""cursor: hand;"" onDblclick=""" & strExec & """  onClick=""" & strShortInfoName & """ onMousedown=""" & strFullInfoName & """ class=""" & strClass & """ ID=""Mitem_" & CStr(counter) & """ INFOID=""" & rs("info_id") & """ INFOTYPE=""" & rs("info_type") & """ NAME=""Mitem_" & counter & """>" & HttpUtility.HtmlEncode(Convert.ToString(rs("info_title"))) & "</SPAN>")
+                sb.Append(" <SPAN style=""cursor: hand;"" onDblclick=""" & strEditName & """  onClick=""" & strSelectPage & """ onMousedown=""" & strFileClick & """ class=""" & strClass & """ ID=""Mitem_" & CStr(counter) & """ INFOID=""" & rs("info_id") & """ INFOTYPE=""" & rs("info_type") & """ NAME=""Mitem_" & counter & """>" & HttpUtility.HtmlEncode(Convert.ToString(rs("info_title"))) & "</SPAN>")
                 sb.Append("<input type=""text"" class=""menulinksinvert"" style=""display: none;  border: 1px #006699 dashed;"" contentEditable=""true"" onBlur='updateInfoName(" & rs("info_id") & "," & counter & ");' ID='info_title_edit_" & rs("info_id") & "' value=""" & HttpUtility.HtmlEncode(Convert.ToString(rs("info_title"))) & """>")
 
                 sb.Append("</td></tr>")

@@ -31,11 +31,11 @@ Public Class HyperlinkTreeView
         ' loaded from it.
         direction = _curr.Items("GuiDirection")
 
-        Dim recStr1 As String
+        Dim recStr As String
         Dim rsObj As New Recordset
         ' Top-level categories are those whose parent_id is 0 or null, listed in their sort order.
-        recStr1 = "select info_type,type_id from drarario_info_type where (parent_id=0 or parent_id is null) and site_id=" & _curr.Session("site_id") & " order by sort"
-        rsObj.open(recStr1, False, False)
+        recStr = "select info_type,type_id from drarario_info_type where (parent_id=0 or parent_id is null) and site_id=" & _curr.Session("site_id") & " order by sort"
+        rsObj.open(recStr, False, False)
         Dim treeStr As String
 
         If Not rsObj.eof Then
@@ -45,13 +45,13 @@ Public Class HyperlinkTreeView
             If counter = 0 Then
                 treeStr &= "<tr height=""0""><td height=""2""></td><td height=""2""><img src=""../app_images/root.gif""></td>    </tr>"
             End If
-            Dim XXR As String = "none"
+            Dim display As String = "none"
 
             While Not rsObj.eof
 
                 treeStr &= "<tr height=""0""> <td height=""2"" width=""10""></td><td height=""2"">" & vbCrLf
                 treeStr = treeStr.Replace("#info_type#", rsObj("info_type"))
-                treeStr = treeStr.Replace("#Xdisplay#", XXR)
+                treeStr = treeStr.Replace("#Xdisplay#", display)
                 treeStr &= GetTreeNode(rsObj("type_id"), 0, True)
                 treeStr += " </td></tr>" & vbCrLf
                 rsObj.movenext()

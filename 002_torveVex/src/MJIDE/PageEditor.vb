@@ -19,7 +19,7 @@ Public Class PageEditor
 	''' </summary>
 	Function getPageForEditor(ByVal template_id) As String
 		Dim cmd As New TaldaTo.Recordset
-		Dim sql As Object, template_data, fname As String
+		Dim sql As Object, template_data, html As String
 		' Val keeps only the leading number, so the query always gets a numeric id.
 		sql = "select file_name from drarario_asp_templates where template_id=" & Val(template_id & "")
 		cmd.open(sql)
@@ -31,9 +31,9 @@ Public Class PageEditor
 		cmd = Nothing
 		
 		
-		fname = template_data
+		html = template_data
         
-		fname = Replace(fname, "<body", "<body contentEditable=true", 1, -1, vbTextCompare)
+		html = Replace(html, "<body", "<body contentEditable=true", 1, -1, vbTextCompare)
         	
 		Dim tag_start_pos As Object, tag_end_pos As Integer
 		Dim component, comp_body As String
@@ -42,19 +42,19 @@ Public Class PageEditor
 		
 		Do While tag_start_pos <> 0
 			' InStr gives 0 when no tag remains, which ends the loop.
-			tag_start_pos = InStr(tag_start_pos, fname, "<PC:", vbTextCompare)
+			tag_start_pos = InStr(tag_start_pos, html, "<PC:", vbTextCompare)
 			If tag_start_pos > 0 Then
-				tag_end_pos = InStr(tag_start_pos, fname, "/>", vbTextCompare)
+				tag_end_pos = InStr(tag_start_pos, html, "/>", vbTextCompare)
 				' The +2 keeps "/>": a tag at 10 with "/>" at 30 gives length 22.
-				component = Mid(fname, tag_start_pos, tag_end_pos - tag_start_pos + 2)
+				component = Mid(html, tag_start_pos, tag_end_pos - tag_start_pos + 2)
 				comp_body = "<Component contenteditable=false>Text Object" & component & "</Component>"
 				' Wraps this copy alone; the scan goes on right after its wrapper.
-				fname = Left(fname, tag_start_pos - 1) & comp_body & Mid(fname, tag_end_pos + 2)
+				html = Left(html, tag_start_pos - 1) & comp_body & Mid(html, tag_end_pos + 2)
 				tag_start_pos = tag_start_pos + comp_body.Length
 			End If
 		Loop
-		fname = "<div id=""EditTemplate"">" & fname & "</div>"
-		Return fname
+		html = "<div id=""EditTemplate"">" & html & "</div>"
+		Return html
 	End Function
 	
 	''' <summary>
@@ -79,11 +79,11 @@ Public Class PageEditor
 	
 	Private Function SaveTextToFile(ByVal strData As String, ByVal FullPath As String, Optional ByVal ErrInfo As String = "") As Boolean
 		Dim bAns As Boolean = False
-		Dim objReader As System.IO.StreamWriter
+		Dim objWriter As System.IO.StreamWriter
 		Try
-			objReader = New System.IO.StreamWriter(FullPath)
-			objReader.Write(strData)
-			objReader.Close()
+			objWriter = New System.IO.StreamWriter(FullPath)
+			objWriter.Write(strData)
+			objWriter.Close()
 			bAns = True
 		Catch Ex As Exception
 			ErrInfo = Ex.Message

@@ -23,7 +23,6 @@ Public Class TreeView
 		Dim info_type, info_type_name As Object
 		Dim sort As Object
 		Dim rsInfo As TaldaTo.Recordset
-		Dim Link As String
 		Dim strSQL As String
 		Dim oldFileClick, EditInfo As String
 		Dim [class] As String
@@ -215,17 +214,17 @@ Public Class TreeView
 	Private Sub makeTreeString(ByVal info_type As Integer)
 		Dim rstemp As Object
 		Dim sSQL As String
-		Dim tmpVar As Integer
+		Dim parent_id As Integer
 		sSQL = "select parent_id,info_type from drarario_info_type "
 		sSQL = sSQL & " where drarario_info_type.info_type=" & info_type
 
 		rstemp = New TaldaTo.Recordset
 
-		tmpVar = rstemp.getresult(sSQL)
-		ITreeString = ITreeString & "TREEARR[TREEARR.length]=" & CStr(info_type) & ";"
+		parent_id = rstemp.getresult(sSQL)
+		ITreeString = ITreeString & "TREEARR[TREEARR.length]=" & info_type & ";"
 		rstemp.close()
-		If tmpVar Then
-			sSQL = "select info_type from drarario_info_type where type_id=" & tmpVar
+		If parent_id Then
+			sSQL = "select info_type from drarario_info_type where type_id=" & parent_id
 			makeTreeString(rstemp.getresult(sSQL))
 			rstemp.close()
 		End If
@@ -285,7 +284,6 @@ Public Class TreeView
 		Dim info_type As Object
 		Dim sort As Object
 		Dim rsInfo As TaldaTo.Recordset
-		Dim Link As String
 		Dim strSQL As String
 		Dim oldFileClick, EditInfo, link_file As String
 		Dim [class] As String

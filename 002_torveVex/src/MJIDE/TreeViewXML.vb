@@ -162,8 +162,8 @@ Public Class TreeViewXML
 		
 		
 		Dim rsFiles As New Recordset
-		Dim s As String
-		Dim classTXT As String
+		Dim ClickTXT As String
+		Dim SelectTXT As String
 		Dim EditTXT As String
 		Dim infoPath As String
 		rsFiles.open(strSQL,false,false)
@@ -196,13 +196,13 @@ Public Class TreeViewXML
 			' language_id 1, info_type 5 and info_id 42 give "/1/5/42.aspx".
 			infoPath = "/" & rsFiles("language_id") & "/" & rsFiles("info_type") & "/" & rsFiles("info_id") & ".aspx"
 			
-			s = "fileClick('" & infoPath & "' ," & rsFiles("info_id") & "," & rsFiles("info_type") & "," & counter & ");"""
+			ClickTXT = "fileClick('" & infoPath & "' ," & rsFiles("info_id") & "," & rsFiles("info_type") & "," & counter & ");"""
 			
-			classTXT = "selectPage('" & infoPath & "' ," & rsFiles("info_id") & "," & counter & ");  "
+			SelectTXT = "selectPage('" & infoPath & "' ," & rsFiles("info_id") & "," & counter & ");  "
 			
 			EditTXT = "EditInfoName(" & rsFiles("info_id") & "," & counter & ");"
 			
-			sb.Append(" <SPAN style=""cursor: hand;"" onDblclick=""" & EditTXT & """  onClick=""" & classTXT & """ onMousedown=""" & s & """ class=""" & XXsortClass & """ ID=""Mitem_" & counter & """ INFOID=""" & rsFiles("info_id") & """ INFOTYPE=""" & rsFiles("info_type") & """ NAME=""Mitem_" & counter & """>" & HttpUtility.HtmlEncode("" & rsFiles("info_title")) & "</SPAN>")
+			sb.Append(" <SPAN style=""cursor: hand;"" onDblclick=""" & EditTXT & """  onClick=""" & SelectTXT & """ onMousedown=""" & ClickTXT & """ class=""" & XXsortClass & """ ID=""Mitem_" & counter & """ INFOID=""" & rsFiles("info_id") & """ INFOTYPE=""" & rsFiles("info_type") & """ NAME=""Mitem_" & counter & """>" & HttpUtility.HtmlEncode("" & rsFiles("info_title")) & "</SPAN>")
 
 			sb.Append("<input type=""text"" class=""menulinksinvert"" style=""display: none;  border: 1px #006699 dashed;"" contentEditable=""true"" onBlur='updateInfoName(" & rsFiles("info_id") & "," & counter & ");' ID='info_title_edit_" & rsFiles("info_id") & "' value=""" & HttpUtility.HtmlEncode("" & rsFiles("info_title")) & """>")
 

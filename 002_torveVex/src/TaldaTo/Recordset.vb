@@ -123,9 +123,8 @@ Namespace TaldaTo
             Dim temp_sqlWithOutWhere As String = ""
             Dim whereClause As String = ""
 
-            Dim CurPKIndex, Sqllen, TablePK As Integer
-            Dim del As Boolean
-            dim c As Integer = 0
+            Dim tableEnd, tableStart As Integer
+            Dim hasWhere As Boolean
             'clearout row
             _datarows = New ArrayList
 
@@ -154,20 +153,19 @@ Namespace TaldaTo
             _commandText = _commandText.Replace("  ", " ")
 
             'get table name
-            TablePK = InStr(1, _commandText, " from ", CompareMethod.Text)
-            If TablePK = 0 Then
-                Dim Ex As New System.Exception("No from clause")
-                Throw Ex
+            tableStart = InStr(1, _commandText, " from ", CompareMethod.Text)
+            If tableStart = 0 Then
+                Throw New System.Exception("No from clause")
             End If
-            TablePK = TablePK + 5
+            tableStart = tableStart + 5
 
-            Sqllen = _commandText.IndexOf(" ", TablePK)
-            If Sqllen < 0 Then Sqllen = _commandText.Length
+            tableEnd = _commandText.IndexOf(" ", tableStart)
+            If tableEnd < 0 Then tableEnd = _commandText.Length
 
             Dim Sql_As_Array() As String
             Dim StrArray() As Char
 
-            If TablePK > 0 Then _tableName = _commandText.Substring(TablePK, (Sqllen - TablePK))
+            If tableStart > 0 Then _tableName = _commandText.Substring(tableStart, (tableEnd - tableStart))
 
             StrArray = " where ".ToCharArray
 
@@ -178,7 +176,7 @@ Namespace TaldaTo
             If _commandText.IndexOf(" where ") > 0 Then
                 temp_sqlWithOutWhere = Sql_As_Array(0)
                 whereClause = Sql_As_Array(1)
-                del = True
+                hasWhere = True
             Else
                 temp_sqlWithOutWhere = Sql_As_Array(0)
             End If
@@ -230,7 +228,7 @@ Namespace TaldaTo
                 temp_sqlWithOutWhere = temp_sqlWithOutWhere.Replace("select ", "select " & _PrimaryKey & ", ")
             End If
 
-            If del = True Then _commandText = temp_sqlWithOutWhere & " WHERE " & whereClause
+            If hasWhere = True Then _commandText = temp_sqlWithOutWhere & " WHERE " & whereClause
 
             'only allow if pageSize not 0
             If _PageSize > 0 Then
@@ -369,7 +367,7 @@ Namespace TaldaTo
                 Dim enum_ As IDictionaryEnumerator = _DR.GetEnumerator()
                 Dim i As Integer
                 Try
-                    i = 0 'used to know when to exit *important
+                    i = 0 'counts the fields written, so a comma goes before all but the first
                     While enum_.MoveNext()
                         If Not IsDBNull(_DR(enum_.Key).value) Then
                             If i > 0 Then
@@ -388,7 +386,7 @@ Namespace TaldaTo
 
                 enum_.Reset()
                 Fields = Fields.Append(" ) VALUES ( ")
-                i = 0 'used to know when to exit *important
+                i = 0 'counts the values written, so a comma goes before all but the first
                 If _connectionString = Nothing Then
                     _connectionString = _context.Application("connectionString")
                 End If
@@ -568,7 +566,7 @@ Namespace TaldaTo
             'Be aware that this function should not be very professionaly writen
             'It does work but needs to be improved
             _DR = _datarows.Item(_RC)
-            Dim command2
+            Dim command
             'what is the table name
             Dim TableStr As Object = _commandText
             Dim StartPosNo, EndPosNo As Object
@@ -603,9 +601,9 @@ Namespace TaldaTo
                 _context.Response.End()
             End Try
 
-            command2 = New OleDbCommand(Sql, connection)
-            command2.Parameters.Add(New OleDbParameter(_PrimaryKey, keyValue))
-            command2.ExecuteNonQuery()
+            command = New OleDbCommand(Sql, connection)
+            command.Parameters.Add(New OleDbParameter(_PrimaryKey, keyValue))
+            command.ExecuteNonQuery()
             connection.Close()
         End Function
 
