@@ -20,8 +20,8 @@ Public Class folders
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Prerender()
-        Dim c As New MelvoLio.ImageBank
-        lblTree.Text = c.GetFolderTree
+        Dim bank As New MelvoLio.ImageBank
+        lblTree.Text = bank.GetFolderTree
         Me.DataBind()
     End Sub
 

@@ -20,15 +20,15 @@ Public Class image_bank_folders
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Prerender()
-        Dim c As New MelvoLio.ImageBank
+        Dim bank As New MelvoLio.ImageBank
         If Request("mode") = "delete_folder" Then
-            c.deleteFolder(CInt(Request("folder_id")))
+            bank.deleteFolder(CInt(Request("folder_id")))
         End If
         If Request("mode") = "move_folder" Then
             ' send id of folder to be moved, and new parent folder id
-            c.MoveFolder(Request("folder_id"), Request("new_folder_id"))
+            bank.MoveFolder(Request("folder_id"), Request("new_folder_id"))
         End If
-        lblTree.Text = c.GetFolderTree
+        lblTree.Text = bank.GetFolderTree
         Me.DataBind()
     End Sub
 

@@ -107,10 +107,10 @@ Public Class image_properties_S
             UploadDir = Server.MapPath(UploadTo)
             fname = UploadDir & _Fname
 
-            Dim tmp4 As String
+            Dim ext As String
             tmpA = Split(fname, ".")
-            tmp4 = tmpA(tmpA.Length - 1)
-            If tmp4 = "gif" Or tmp4 = "jpg" Or tmp4 = "png" Or tmp4 = "bmp" Then
+            ext = tmpA(tmpA.Length - 1)
+            If ext = "gif" Or ext = "jpg" Or ext = "png" Or ext = "bmp" Then
                 img = System.Drawing.Image.FromFile(fname)
                 _width = img.Width
                 _height = img.Height
@@ -125,9 +125,9 @@ Public Class image_properties_S
             media.filePath = ""
             IMGSTR = media.get_material_string_original(_Fname, 0, 0, "", "Default")
             size = media.CalcFileSize(fi.Length)
-            Dim pic As Object = Split(_Fname, "@")
-            If UBound(pic) > 0 Then
-                _Fname = pic(1)
+            Dim nameParts As Object = Split(_Fname, "@")
+            If UBound(nameParts) > 0 Then
+                _Fname = nameParts(1)
             End If
             Me.DataBind()
         End If

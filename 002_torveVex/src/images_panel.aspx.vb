@@ -153,7 +153,7 @@ Public Class images_panel
         If Request("display_mode") = "" Or Request("display_mode") = "normal" Then
             Dim mySql
             Dim myRec2 As TaldaTo.Recordset
-            Dim file_name, temp, class_temp
+            Dim file_name, displayName, shortName
             ' A missing folder_id gives Val 0, so only folder 0 is listed.
             mySql = "select * from drarario_editor_materials where folder_id=" & Val(folder_id) & " and site_id=" & Session("site_id")
             myRec2 = New TaldaTo.Recordset
@@ -164,17 +164,17 @@ Public Class images_panel
                 file_name = myRec2("file_name")
                 If InStr(1, file_name, "@") > 0 Then
                     file_name = Split(file_name, "@")
-                    temp = file_name(1)
+                    displayName = file_name(1)
                 Else
-                    temp = file_name
+                    displayName = file_name
                 End If
 
                 ' Names over 9 characters are cut for the short label. "holiday_photo.jpg" becomes
                 ' "holiday_p..", while TFname keeps the full name.
-                If Len(temp) > 9 Then
-                    class_temp = Left(temp, 9) & ".."
+                If Len(displayName) > 9 Then
+                    shortName = Left(displayName, 9) & ".."
                 Else
-                    class_temp = temp
+                    shortName = displayName
                 End If
 
 
@@ -188,8 +188,8 @@ Public Class images_panel
                 ' to imageList.
                 myRec2("IMGstr") = myThumb_str
                 myRec2("IMGstr_original") = myFULL_str
-                myRec2("Xname") = class_temp
-                myRec2("TFname") = temp
+                myRec2("Xname") = shortName
+                myRec2("TFname") = displayName
                 myRec2("fileSize") = IMGobj.CalcFileSize(IMGobj.fileSize)
 
                 myRec2.movenext()

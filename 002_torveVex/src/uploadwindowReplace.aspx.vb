@@ -35,13 +35,13 @@ Public Class uploadwindowReplace
 
     Function NewthumbSize(ByVal currentwidth, ByVal currentheight)
         'calculate the right size on thumbnail
-        Dim NewSize As Double
+        Dim ratio As Double
         If currentheight > currentwidth Then
-            NewSize = 60 / currentheight
+            ratio = 60 / currentheight
         Else
-            NewSize = 60 / currentwidth
+            ratio = 60 / currentwidth
         End If
-        Dim siz As System.Drawing.Size = New System.Drawing.Size(currentwidth * NewSize, currentheight * NewSize)
+        Dim siz As System.Drawing.Size = New System.Drawing.Size(currentwidth * ratio, currentheight * ratio)
         If siz.Height < 1 Then
             siz.Height = 1
         End If

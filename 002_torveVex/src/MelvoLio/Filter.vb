@@ -30,13 +30,13 @@ Public Class Filter
             Case "Invert"
                 Dim y
                 Dim x
-                Dim q
+                Dim PixelColor
 
                 For y = 0 To myBitMap.Height - 1
                     For x = 0 To myBitMap.Width - 1
-                        q = myBitMap.GetPixel(x, y) 'Get a pixel from the bitmap
+                        PixelColor = myBitMap.GetPixel(x, y) 'Get a pixel from the bitmap
                         ' Alpha is forced to 255, so any transparency in the picture is lost.
-                        myBitMap.SetPixel(x, y, System.Drawing.Color.FromArgb(255, 255 - q.r, 255 - q.g, 255 - q.b)) 'set the pixel at that location to the inverted color
+                        myBitMap.SetPixel(x, y, System.Drawing.Color.FromArgb(255, 255 - PixelColor.r, 255 - PixelColor.g, 255 - PixelColor.b)) 'set the pixel at that location to the inverted color
 
                     Next
                 Next

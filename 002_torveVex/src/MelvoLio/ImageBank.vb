@@ -91,7 +91,6 @@ Namespace MelvoLio
         Public Function GetFolderTree() As String
             Dim sb As New StringBuilder
             Dim Context As HttpContext = HttpContext.Current
-            Dim children As Boolean
             Dim counter As Integer
             Dim folderBuff As Recordset
             Dim sql As String

@@ -29,18 +29,18 @@ Public Class mediaClass
 
   Private Function TempFileName()
     Dim context As HttpContext = HttpContext.Current
-    Dim myext As Object
-    Dim idx As Object
+    Dim baseName As Object
+    Dim parts As Object
     Dim ext As String
     Dim strName As String
     strName = _fileName
-    idx = strName.Split(".")
-    myext = VB.Left(strName, InStrRev(strName, ".") - 1)
-    ext = idx(UBound(idx))
+    parts = strName.Split(".")
+    baseName = VB.Left(strName, InStrRev(strName, ".") - 1)
+    ext = parts(UBound(parts))
     If context.Session("PhotoWorkStage") > 0 Then
-      TempFileName = _filePath & "/temp/" & myext & "_" & context.Session("PhotoWorkStage") & "." & ext
+      TempFileName = _filePath & "/temp/" & baseName & "_" & context.Session("PhotoWorkStage") & "." & ext
     Else
-      TempFileName = _filePath & myext & "." & ext
+      TempFileName = _filePath & baseName & "." & ext
     End If
   End Function
 
@@ -119,8 +119,8 @@ Public Class mediaClass
       End If
       
       _fileName = rs("file_name")
-      Dim idx = Split(_fileName, ".")
-      Dim ext = idx(UBound(idx))
+      Dim parts = Split(_fileName, ".")
+      Dim ext = parts(UBound(parts))
       If System.IO.File.Exists(context.Server.MapPath(_filePath) & _fileName) Then
         'if thumb OK determine real size
         If ThumbOK(ext) Then
@@ -154,8 +154,8 @@ Public Class mediaClass
       If Not rs.eof Then
         _filePath = context.Application("images_folder")
         _fileName = rs("file_name")
-        Dim idx = Split(_fileName, ".")
-        Dim ext = idx(UBound(idx))
+        Dim parts = Split(_fileName, ".")
+        Dim ext = parts(UBound(parts))
         If Not IsDBNull(context.Application(ext)) Then
           If ThumbOK(ext) Then
             If System.IO.File.Exists(context.Server.MapPath(_filePath) & _fileName) Then

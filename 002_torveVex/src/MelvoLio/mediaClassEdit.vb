@@ -535,7 +535,7 @@ Public Class mediaClassEdit
 
 		Dim length As Integer = 0
 
-		Dim rects As Object = Text.Split(vbNewLine)
+		Dim lines As Object = Text.Split(vbNewLine)
 		Dim i As Integer = 0
 		' The box allows fontSize + 20 px per line plus one spare line. Two lines at size 20 give
 		' 3 * 40 = 120.
@@ -545,8 +545,8 @@ Public Class mediaClassEdit
 		Dim strIndex As Integer = 0
 		strIndex = Text.IndexOf(vbNewLine, strIndex)
 
-		For i = 0 To rects.length - 1
-			strlength = rects(i).length
+		For i = 0 To lines.length - 1
+			strlength = lines(i).length
 			If strlength > length Then
 				length = strlength
 			End If
