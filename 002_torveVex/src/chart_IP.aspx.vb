@@ -34,7 +34,7 @@ Public Class chart_IP
         Server.ScriptTimeout = 99999
 
         Dim objRec As TaldaTo.Recordset
-        Dim filter_mode, thefilter, mailer, wrap, sql, reporter, date_format, visit_date
+        Dim filter_mode, thefilter, mailer, sql, reporter, date_format
         Dim theday = Request("theday")
         Dim themonth = Request("themonth")
         Dim theyear = Request("theyear")

@@ -35,7 +35,7 @@ Public Class chart_pages
 
         Dim date_format = Request("date_format")
         Dim objRec As TaldaTo.Recordset
-        Dim filter_mode, thefilter, mailer, wrap, sql, reporter, visit_date
+        Dim filter_mode, thefilter, mailer, sql, reporter
         Dim theday = Request("theday")
         Dim themonth = Request("themonth")
         Dim theyear = Request("theyear")

@@ -33,7 +33,7 @@ Public Class chart_sessions
 
         Dim date_format = Request("date_format")
         Dim objRec As TaldaTo.Recordset
-        Dim filter_mode, thefilter, mailer, wrap, sql, reporter, visit_date
+        Dim filter_mode, thefilter, mailer, sql, reporter
         Dim theday = Request("theday")
         Dim themonth = Request("themonth")
         Dim theyear = Request("theyear")
@@ -71,7 +71,6 @@ Public Class chart_sessions
         sql = sql & "  GROUP BY   session_id order by (max( date_entered)-min( date_entered))  desc"
         total_pages = 0
         Dim total_requests = 0
-        Dim session_timer
 
         objRec.connectionString = Session("connectionStringLOG")
         objRec.open(sql)
@@ -100,7 +99,7 @@ Public Class chart_sessions
 Function CallTimeSeconds(StartTime As Date, EndTime As Date)
 
     Dim elapsedTime As TimeSpan
-    Dim ElapsedMinutes, ElapsedSeconds
+    Dim ElapsedSeconds
     Dim inHour, inMinute, inSecond
     Dim outHour, outMinute, outSecond
 

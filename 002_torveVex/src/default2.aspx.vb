@@ -111,9 +111,9 @@ Public Class _default2 : Inherits iChangePage
             site_id = Request("site_id")
 
             site_id = CInt(site_id)
-            Dim today2 As Object
-            today2 = Trim(Request("older_date"))
-            Dim sql As Object = "select * from  [" & Replace(CStr(Xtable_name), "]", "]]") & "] where site_id=" & site_id & " and date_entered<=convert(datetime,'" & Replace(CStr(today2), "'", "''") & "',103)"
+            Dim olderDate As Object
+            olderDate = Trim(Request("older_date"))
+            Dim sql As Object = "select * from  [" & Replace(CStr(Xtable_name), "]", "]]") & "] where site_id=" & site_id & " and date_entered<=convert(datetime,'" & Replace(CStr(olderDate), "'", "''") & "',103)"
             Dim rs00 As New TaldaTo.Recordset
             Dim DATAfld As Object
 

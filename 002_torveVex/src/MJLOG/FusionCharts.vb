@@ -75,7 +75,7 @@ Public Class FusionCharts
         ' 3) Close the connection.
         ' 4) return an XML string containing chart definition to calling template/page
         Get
-            Dim listColorSeries As Object
+            Dim strGroupBy As Object
 
             Dim strCaption As Object
             Dim strsubCaption As Object
@@ -90,22 +90,22 @@ Public Class FusionCharts
             Select Case date_format
                 Case "day"
                     strQuery = "select  COUNT (session_id) AS number_of_visits ,thehour from " & xtable_name & " WHERE "
-                    listColorSeries = " GROUP BY thehour order by thehour"
+                    strGroupBy = " GROUP BY thehour order by thehour"
                     strCaption = "User trends -  Requests Per Hour"
                     strsubCaption = "Time Of Day"
                 Case "week"
                     strQuery = "select  COUNT (session_id) AS number_of_visits ,theday,themonth from " & xtable_name & " WHERE "
-                    listColorSeries = " GROUP BY theday ,themonth order by theday,themonth"
+                    strGroupBy = " GROUP BY theday ,themonth order by theday,themonth"
                     strCaption = "User trends -  Requests Per Day"
                     strsubCaption = "Day In Week"
                 Case "month"
                     strQuery = "select  COUNT (session_id) AS number_of_visits  ,theday from " & xtable_name & " WHERE "
-                    listColorSeries = " GROUP BY  theday order by theday"
+                    strGroupBy = " GROUP BY  theday order by theday"
                     strCaption = "User trends -  Requests Per Day"
                     strsubCaption = "Day In Month"
                 Case "year"
                     strQuery = "select  COUNT (session_id) AS number_of_visits ,themonth from " & xtable_name & " WHERE "
-                    listColorSeries = " GROUP BY themonth order by themonth"
+                    strGroupBy = " GROUP BY themonth order by themonth"
                     strCaption = "User trends -  Requests Per Month"
                     strsubCaption = "Month In Year"
             End Select
@@ -142,7 +142,7 @@ Public Class FusionCharts
             End If
 
 
-            strQuery = strQuery & listColorSeries
+            strQuery = strQuery & strGroupBy
 
 
             ' Create recordset

@@ -62,13 +62,13 @@ Public Class reporter
         reportsARR(10) = "Depth,Color Depth,stats/reports/color_chart.aspx?,chart_pie"
     End Sub
     Function DisplayReportList(ByVal requestedReports) As String
-        Dim info_url, report_name, x, ssx, desc, line, arr
+        Dim info_url, report_name, x, report_type, desc, line, arr
         For x = 0 To UBound(reportsARR) - 1
             arr = Split(reportsARR(x), ",")
             report_name = arr(0)
             desc = arr(1)
             info_url = arr(2)
-            ssx = arr(3)
+            report_type = arr(3)
             line = line & "<tr><td width=""1%"" CLASS=""datarow""><input name=""requestedReports"" type=""checkbox"" id=""requestedReports"" value=""" & report_name & """"
             If InStr(1, requestedReports, report_name) > 0 Then line = line & "checked"
 
@@ -147,7 +147,7 @@ Public Class reporter
         Dim context As System.Web.HttpContext = System.Web.HttpContext.Current
         site_id = context.Session("site_id")
 
-        Dim this_day, this_month, this_year, this_hour
+        Dim this_day, this_month, this_year
         Dim strsql, db_type, uniqe_users_field, number_of_visits_field As String
         this_day = day
         this_month = month
@@ -180,8 +180,8 @@ Public Class reporter
                     strsql = strsql & " and mailer=1"
                 End If
 
-                Dim rs2, rs22 As TaldaTo.Recordset
-                Dim result, strsql3, rs2_strsql As String
+                Dim rs2 As TaldaTo.Recordset
+                Dim rs2_strsql As String
                 rs2 = New TaldaTo.Recordset
                 rs2.connectionString = context.Session("connectionStringLOG")
                 rs2_strsql = "select count(serial) AS results " & strsql
@@ -230,8 +230,8 @@ Public Class reporter
                     strsql = strsql & " and mailer=1"
                 End If
 
-                Dim rs2, rs22 As TaldaTo.Recordset
-                Dim result, strsql3, rs2_strsql As String
+                Dim rs2 As TaldaTo.Recordset
+                Dim rs2_strsql As String
                 rs2 = New TaldaTo.Recordset
                 rs2.connectionString = context.Session("connectionStringLOG")
                 rs2_strsql = "select count(serial) AS results " & strsql
@@ -270,8 +270,8 @@ Public Class reporter
                     strsql = strsql & " and mailer=1"
                 End If
 
-                Dim rs2, rs22 As TaldaTo.Recordset
-                Dim result, strsql3, rs2_strsql As String
+                Dim rs2 As TaldaTo.Recordset
+                Dim rs2_strsql As String
                 rs2 = New TaldaTo.Recordset
                 rs2.connectionString = context.Session("connectionStringLOG")
                 rs2_strsql = "select count(serial) AS results " & strsql
@@ -312,8 +312,8 @@ Public Class reporter
                     strsql = strsql & " and mailer=1"
                 End If
 
-                Dim rs2, rs22 As TaldaTo.Recordset
-                Dim result, strsql3, rs2_strsql As String
+                Dim rs2 As TaldaTo.Recordset
+                Dim rs2_strsql As String
                 rs2 = New TaldaTo.Recordset
                 rs2.connectionString = context.Session("connectionStringLOG")
                 rs2_strsql = "select count(serial) AS results " & strsql
@@ -343,14 +343,14 @@ Public Class reporter
 
     Function reportListLinks(ByVal requestedReports) As String
         Dim n As Object = 0
-        Dim report_name, info_url, desc, x, ssx, boers, arr
+        Dim report_name, info_url, desc, x, report_type, boers, arr
         Dim line As String
         For x = 0 To UBound(reportsARR) - 1
             arr = Split(reportsARR(x), ",")
             report_name = arr(0)
             desc = arr(1)
             info_url = arr(2)
-            ssx = arr(3)
+            report_type = arr(3)
             If InStr(1, requestedReports, report_name & ",") > 0 Then
                 line = line & " <td WIDTH=""26%""><a HREF=""#" & report_name & """ CLASS=""report_links"" onClick=""panel('" & report_name & "_panel','" & info_url & boers & "');"">" & desc & "</a></td>"
                 If n Mod 3 = 0 And n > 0 Then
@@ -366,7 +366,7 @@ Public Class reporter
     ''' generates the html code for the reports
     ''' </summary>
     Function renderReports(ByVal requestedReports)
-        Dim info_url, report_name, desc, line, ref_name, arr
+        Dim info_url, report_name, desc, line, report_type, arr
         Dim x As Integer
 
         For x = 0 To UBound(reportsARR) - 1
@@ -374,7 +374,7 @@ Public Class reporter
             report_name = arr(0)
             desc = arr(1)
             info_url = arr(2)
-            ref_name = arr(3)
+            report_type = arr(3)
             If InStr(1, requestedReports, report_name & ",") > 0 Then
                 line = line & "<tr><td COLSPAN=""4""><A name=""" & report_name & """></A><table WIDTH=""100%"" BORDER=""0"" CELLSPACING=""0"" CELLPADDING=""0"">"
                 line = line & "<tr><td CLASS=""PanelLine""><span title=""Open/Close this panel"" align=""right"" onClick=""panel('" & report_name & "_panel','" & info_url & "');"" style=""cursor: hand""><span CLASS=""symbol"">4</span> "
@@ -383,7 +383,7 @@ Public Class reporter
                 line = line & "<td width=""1"" align=""right"" valign=""top"" CLASS=""PanelLine""><table width=""15"" height=""100%"" border=""0"" cellpadding=""0"" cellspacing=""0"">"
                 line = line & "<tr><td align=""center"" valign=""middle"" class=""chart_links"" width=""1"">"
                 'Show "full view" symbol ONLY for simple reports
-                If ref_name = "simple" Then
+                If report_type = "simple" Then
                     line = line & "<span  title=""Full View""  align=""right"" onClick=""scrollToggle('" & report_name & "_div');"" style=""cursor: hand"" CLASS=""symbol"">2</span>"
                 Else 'show the dropbox for chart reports
                     line = line & "<select class=""smallBTN"" onChange=""ChangeChart('" & report_name & "',this.value,'" & info_url & "');"">"
@@ -401,10 +401,10 @@ Public Class reporter
                 line = line & "<td colspan=""2"" VALIGN=""BOTTOM"" class=""BlackBorder"" ID=""chart5"" >"
                 line = line & "<A name=""" & report_name & """></A>"
 
-                If ref_name = "chart_simple" Then
+                If report_type = "chart_simple" Then
                     'render SS2 Chart report
                     line = line & "<div ID=""" & report_name & "_DIV"" NAME=""" & report_name & "_DIV"" style=""position: relative; overflow: hidden; height: 450px""></div>"
-                ElseIf ref_name = "chart_pie" Then
+                ElseIf report_type = "chart_pie" Then
                     'render Pie chart report
                     line = line & "<div ID=""" & report_name & "_DIV"" NAME=""" & report_name & "_DIV"" style=""position: relative; overflow: hidden; height: 400px""><table><tr><td><div id=""" & report_name & "_pie""></div></td><td><div id=""" & report_name & "_legend""></div></td></tr></table></div>"
 
