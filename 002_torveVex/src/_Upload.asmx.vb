@@ -132,7 +132,7 @@ Imports System.ComponentModel
 				temp = New FileStream(physicalName, FileMode.OpenOrCreate, FileAccess.ReadWrite)
 				
 				Dim i As Integer
-				For i = 0 To CType(imgdata.Length - 1, Integer)
+				For i = 0 To imgdata.Length - 1
 					temp.WriteByte(imgdata(i))
 				Next i
 				

@@ -28,20 +28,20 @@ Public Class file
         Dim Sql As String
         upload_id = ""
         If Request("folder_id_list") <> Nothing Then
-            folder_id = Request("folder_id_list").ToString
+            folder_id = Request("folder_id_list")
         Else
             folder_id = 0
         End If
 
-        Dim fileidentity As Object
-        fileidentity = Trim(Request("validate"))
+        Dim validateFlag As Object
+        validateFlag = Trim(Request("validate"))
         file_name = Trim(Request("file_name"))
         owner_id = Trim(Request("owner_id"))
         file_title = Request("file_title")
         password = Request("password")
         date_entered = Request("date_entered")
         upload_id = Request("upload_id")
-        If fileidentity = "1" Then
+        If validateFlag = "1" Then
             Dim table As New TaldaTo.Recordset
             If upload_id = "" Then
                 Sql = "select file_name, upload_id,site_id,file_title,passwordSTR, folder_id ,owner_id from drarario_upload_manager where upload_id=0"
@@ -83,8 +83,8 @@ Public Class file
             readTable = Nothing
         End If
 
-        Dim MJappEmailNoti As New MJIDE.MJapp
-        MJappEmailNoti.uploadManagerFolderList(folder_id_list, folder_id)
+        Dim MainApp As New MJIDE.MJapp
+        MainApp.uploadManagerFolderList(folder_id_list, folder_id)
         DataBind()
     End Sub
 End Class

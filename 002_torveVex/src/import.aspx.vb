@@ -29,7 +29,7 @@ Public Class import
 
 
 		If Request.Item("validate") = "1" And Request.Item("list_id") <> "" AndAlso MJmail.IDE.SiteList(Val(list_id)) Then
-			Dim emailInRow
+			Dim columnNames
 			Dim lst_data() As String = Split(thefile, vbNewLine)
 			Dim row
 			Dim rst As New TaldaTo.Recordset
@@ -37,10 +37,10 @@ Public Class import
 			Dim emailColumn
 			Dim col
 
-			emailInRow = Split(lst_data(0), ",")
+			columnNames = Split(lst_data(0), ",")
 			sql = "select site_id, "
-			For col = 0 To UBound(emailInRow)
-				If Trim(emailInRow(col)) = "email" Then
+			For col = 0 To UBound(columnNames)
+				If Trim(columnNames(col)) = "email" Then
 					emailColumn = col
 				End If
 			Next
@@ -48,11 +48,11 @@ Public Class import
 
 			For row = 1 To UBound(lst_data)
 
-				If Trim(lst_data(row)).ToString <> "" Then
+				If Trim(lst_data(row)) <> "" Then
 
 
 					Dim data() As String = Split(Trim(lst_data(row)), ",")
-					ReDim Preserve data(UBound(emailInRow))
+					ReDim Preserve data(UBound(columnNames))
 
 					If Not IsDBNull(data) Then
 						sql = "select *  from drarario_mail_subscriptions where email='" & Replace(data(emailColumn), "'", "''") & "' and list_id=" & Val(list_id)
@@ -68,8 +68,8 @@ Public Class import
 						End If
 
 						If msg = "" Then
-							For col = 0 To UBound(emailInRow)
-								rst.item(Trim(emailInRow(col))) = Trim(data(col))
+							For col = 0 To UBound(columnNames)
+								rst.item(Trim(columnNames(col))) = Trim(data(col))
 							Next
 							rst.item("list_id") = list_id
 							rst.item("site_id") = Session("site_id")

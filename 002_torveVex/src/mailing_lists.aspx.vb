@@ -60,10 +60,8 @@ Public Class mailing_lists
 
 		If Request.Item("list_id") <> "" And Request.Item("list_id") <> "%" Then
 			list_by_list_id = CType(Request.Item("list_id"), Integer)
-			list_by_list_id = list_by_list_id
 		Else
 			list_by_list_id = CType(Request.Item("list_by_list_id"), Integer)
-			list_by_list_id = list_by_list_id
 		End If
 
 

@@ -49,10 +49,8 @@ Public Class reciepients
 
 		If Request.Item("list_id") <> "" And Request.Item("list_id") <> "%" Then
 			list_by_list_id = CType(Request.Item("list_id"), Integer)
-			list_by_list_id = list_by_list_id
 		Else
 			list_by_list_id = CType(Request.Item("list_by_list_id"), Integer)
-			list_by_list_id = list_by_list_id
 		End If
 
 		If Request.Item("keyword") <> "" Then

@@ -22,19 +22,19 @@ Public Class send_frame
 #End Region
 
 	Public Function get_list_size(ByVal list_id) As String
-		Dim sql, val
+		Dim sql, list_size
 		Dim rst As TaldaTo.Recordset
-		sql = "select count(subscription_id) as list_size from drarario_mail_subscriptions where list_id=" & Conversion.Val(list_id)
+		sql = "select count(subscription_id) as list_size from drarario_mail_subscriptions where list_id=" & Val(list_id)
 
 
 		rst = New TaldaTo.Recordset
 		rst.open(CType(sql, String), False, False)
 		If Not rst.eof Then
-			val = rst("list_size")
+			list_size = rst("list_size")
 		End If
 		rst.close()
 		rst = Nothing
-		get_list_size = CType(val, String)
+		get_list_size = CType(list_size, String)
 
 	End Function
 

@@ -33,20 +33,20 @@ Public Class send_mail
             Dim content As String
             Dim footer As String
             Dim date_format As String
-            Dim fp2 As Object
+            Dim reportFile As Object
             Dim sTo As String
             sTo = Request.QueryString("email")
             date_format = Request.QueryString("date_format")
-            fp2 = System.IO.File.CreateText(Server.MapPath(Application("approot") & "/ic/site_stats/emails/report.html"))
+            reportFile = System.IO.File.CreateText(Server.MapPath(Application("approot") & "/ic/site_stats/emails/report.html"))
             content = "<html><head><title>stats report</title>" & _
                     "<meta HTTP-EQUIV='Content-Type' CONTENT='text/html; charset=" & Session("InterfaceEncoding") & "'></head>" & _
                     "<body  LEFTMARGIN='0' TOPMARGIN='0' MARGINWIDTH='0' MARGINHEIGHT='0'>"
             footer = "</body></html>"
             jMailBody = Request("bodystr")
             jMailBody = content & jMailBody & footer
-            fp2.write(jMailBody)
-            fp2.close()
-            fp2 = Nothing
+            reportFile.write(jMailBody)
+            reportFile.close()
+            reportFile = Nothing
             jMailSubject = date_format & " Stats report for " & siteName
             '****************************************************
             '*SMTP MAIL CODE

@@ -31,7 +31,7 @@ Public Class upload_preview
 		End If
 		rsUp.close()
 		rsUp = Nothing
-		If InStr(1, FileName, ".jpg", 1) > 0 Or InStr(1, FileName, ".jpeg", 1) > 0 Or InStr(1, FileName, ".gif", 1) > 0 Or InStr(1, FileName, ".bmp", 1) > 0 Then
+		If InStr(1, FileName, ".jpg", CompareMethod.Text) > 0 Or InStr(1, FileName, ".jpeg", CompareMethod.Text) > 0 Or InStr(1, FileName, ".gif", CompareMethod.Text) > 0 Or InStr(1, FileName, ".bmp", CompareMethod.Text) > 0 Then
 			Response.Write("<img src=""" & Application("images_folder") & "/" & FileName & """>")
 		Else
 			Response.Redirect(Application("images_folder") & "/" & FileName)
