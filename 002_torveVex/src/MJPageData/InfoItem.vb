@@ -133,11 +133,11 @@ Namespace MJPageData
 		''' gives "/s/f/news/1/3/42.aspx".
 		''' </summary>
 		Function getMenu() As ArrayList
-			Dim updatePaths As String
-			updatePaths = "'" & _context.Application("approot") & "/" & _context.Application("FolderSeperator") & "/'&[folder_name]&'/'&[drarario_info.language_id]&'/'&[drarario_info.info_type]&'/'&[info_id]&'.aspx' as Xlink"
+			Dim xlinkColumn As String
+			xlinkColumn = "'" & _context.Application("approot") & "/" & _context.Application("FolderSeperator") & "/'&[folder_name]&'/'&[drarario_info.language_id]&'/'&[drarario_info.info_type]&'/'&[info_id]&'.aspx' as Xlink"
 
 			Dim sql As String
-			sql = "select " & updatePaths & ", drarario_info.language_id, folder_name, drarario_info.info_type,type_id, info_title, info_id from drarario_info INNER JOIN drarario_info_type ON drarario_info_type.info_type=drarario_info.info_type "
+			sql = "select " & xlinkColumn & ", drarario_info.language_id, folder_name, drarario_info.info_type,type_id, info_title, info_id from drarario_info INNER JOIN drarario_info_type ON drarario_info_type.info_type=drarario_info.info_type "
 			sql &= " WHERE drarario_info_type.parent_id= 0 and publish=1 and default_page=1"
 			sql &= " and drarario_info.menu_view=1 "
 			sql &= " and drarario_info.site_id=" & _context.Session("site_id")
@@ -146,7 +146,6 @@ Namespace MJPageData
 			Dim rs As New TaldaTo.Recordset
 			rs.open(sql, False, False)
 
-			Dim recordCount As Integer = 0
 			Return rs.data
 		End Function 'getMenu
 
@@ -156,11 +155,11 @@ Namespace MJPageData
 		''' form as getMenu.
 		''' </summary>
 		Function getFolder(ByVal info_type) As ArrayList
-			Dim updatePaths As String
-			updatePaths = "'" & _context.Application("approot") & "/" & _context.Application("FolderSeperator") & "/'&[folder_name]&'/'& [drarario_info.language_id]&'/'&[drarario_info.info_type]&'/'&[info_id]&'.aspx' as Xlink"
+			Dim xlinkColumn As String
+			xlinkColumn = "'" & _context.Application("approot") & "/" & _context.Application("FolderSeperator") & "/'&[folder_name]&'/'& [drarario_info.language_id]&'/'&[drarario_info.info_type]&'/'&[info_id]&'.aspx' as Xlink"
 
 			Dim sql As String
-			sql = "select  * ," & updatePaths & " FROM drarario_info INNER JOIN drarario_info_type ON drarario_info_type.info_type = drarario_info.info_type "
+			sql = "select  * ," & xlinkColumn & " FROM drarario_info INNER JOIN drarario_info_type ON drarario_info_type.info_type = drarario_info.info_type "
 			sql &= " WHERE drarario_info.info_type= " & IIf(IsNumeric(info_type), info_type, 0) & " and publish=1 and default_page<>1 "
 			sql &= " order by drarario_info.sort"
 			Dim rs As New TaldaTo.Recordset

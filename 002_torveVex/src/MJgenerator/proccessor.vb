@@ -37,13 +37,13 @@ End Function
             'get page
                 Dim arrTemp = Split(FilePath, "/")
 
-                Dim dotPos As Integer = FilePath.LastIndexOf("/") + 1
-                Dim slashPos As Integer = FilePath.LastIndexOf(".aspx")
-                Dim length As Integer = slashPos - dotPos
+                Dim nameStart As Integer = FilePath.LastIndexOf("/") + 1
+                Dim nameEnd As Integer = FilePath.LastIndexOf(".aspx")
+                Dim length As Integer = nameEnd - nameStart
                 If UBound(arrTemp) > 2 Then
                     info_type = arrTemp(UBound(arrTemp) - 1)
                 End If
-                target_page = FilePath.Substring(dotPos, length)
+                target_page = FilePath.Substring(nameStart, length)
                 c.Items("info_id") = target_page
             c.Items("OriginalURL") = c.Request.ServerVariables("URL")
             c.Items("OriginalQUERY_STRING") = c.Request.ServerVariables("QUERY_STRING")
@@ -143,7 +143,6 @@ End Function
             Dim objWebResp As WebResponse
             Dim reader As StreamReader
             Dim responseStream As Stream
-            Dim myE As WebException
             objRequest = WebRequest.Create(target_url)
             objRequest.UserAgent = c.Request.UserAgent
             objRequest.Headers.Add("Generator", "iChange")
@@ -157,8 +156,7 @@ End Function
                 responseStream.Close()
                 iChangeGlobal.iChangePages(cacheFileName) = page_content
             Catch ex As WebException
-                myE = ex
-                c.Response.Write(myE.Message)
+                c.Response.Write(ex.Message)
             End Try
             objRequest = Nothing
             objWebResp = Nothing

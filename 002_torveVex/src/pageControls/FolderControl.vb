@@ -18,11 +18,9 @@ Namespace pageControls
 
 		Private Function editing_str() As String
 			Dim objHttp As HttpContext = HttpContext.Current
-			Dim Output As String
 
 			If Not objHttp.Session("manager_id") = Nothing And Not objHttp.Session("edit_mode") = "disable" Then
-				Output = " UNSELECTABLE=""off"" contentEditable=""true"" style=""  border: 1px #006699 dashed; width: 100%"""
-				Return Output
+				Return " UNSELECTABLE=""off"" contentEditable=""true"" style=""  border: 1px #006699 dashed; width: 100%"""
 			End If
 		End Function
 

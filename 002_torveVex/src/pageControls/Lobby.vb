@@ -247,9 +247,9 @@ Namespace pageControls
             'reset the data in the new recordset from the published live table
             Dim myContext As HttpContext = HttpContext.Current
             ' The request must already hold an MJPageData.InfoItem under "getdata"; without it
-            ' rowleft is Nothing and the next line throws.
-            Dim rowleft As MJPageData.InfoItem = myContext.Items.Item("getdata")
-            rst.data = rowleft.getFolder(_FolderId)
+            ' pageInfo is Nothing and the next line throws.
+            Dim pageInfo As MJPageData.InfoItem = myContext.Items.Item("getdata")
+            rst.data = pageInfo.getFolder(_FolderId)
             rst.movefirst()
 
             'Set the datasource
@@ -324,11 +324,11 @@ Namespace pageControls
             'reset the data in the new recordset from the published live table
             Dim rst As Object = New Recordset
             Dim myContext As HttpContext = HttpContext.Current
-            Dim rowleft As MJPageData.InfoItem = myContext.Items.Item("getdata")
+            Dim pageInfo As MJPageData.InfoItem = myContext.Items.Item("getdata")
             ' Rows take their folder from the page's info_type field, not from the parent's
             ' FolderId; rst is declared Object, so its data member is resolved at run time.
-            Dim FolderId As Integer = rowleft.info.Item("info_type")
-            rst.data = rowleft.getFolder(FolderId)
+            Dim FolderId As Integer = pageInfo.info.Item("info_type")
+            rst.data = pageInfo.getFolder(FolderId)
             ' Children are created before the DataBinding event is raised, so handlers attached to
             ' it find the template's controls in place.
             EnsureChildControls()

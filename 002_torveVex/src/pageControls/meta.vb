@@ -35,8 +35,7 @@ Public Class meta
     Public Property info_id() As String
         Get
             ' The id is read from the request's "getdata" item on every access.
-            Dim ref_id As String = Context.Items.Item("getdata").info("info_id")
-			Return ref_id
+            Return Context.Items.Item("getdata").info("info_id")
 		End Get
 		Set(ByVal Value As String)
 			_info_id = Value
