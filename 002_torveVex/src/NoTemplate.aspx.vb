@@ -65,7 +65,7 @@ Public Class NoTemplate
         If Request.Item("validate") = "1" Then InfoUpdate(Request.Item("info_id"))
         Dim updateID As String
         If Request.Item("info_id") <> "" Then
-            updateID = Request.Item("info_id").ToString
+            updateID = Request.Item("info_id")
         Else
             ' With no info_id in the request, the value placed in Context.Items earlier in the
             ' request is used.
@@ -75,8 +75,8 @@ Public Class NoTemplate
         ' are then left as they are.
         If updateID <> "" AndAlso CDbl(updateID) <> 0 Then
             info = New drarario_info(CInt(updateID))
-            Dim m As New torveVex.MJIDE.MJapp
-            With m
+            Dim app As New torveVex.MJIDE.MJapp
+            With app
                 .FolderList(info_type, info.Item("info_type"), info.Item("language_id"))
                 .TPLList(asp_template, info.Item("asp_template"))
                 .LanguageList(LanguageList, info.Item("language_id"))
@@ -143,21 +143,21 @@ Public Class NoTemplate
         Dim pageid As Integer
 
         page_details = Request.Item("page_details")
-        position = InStr(1, page_details, "info_id=", 1)
+        position = InStr(1, page_details, "info_id=", CompareMethod.Text)
         If position Then
             ' The 8 skips the "info_id=" key itself.
             page_details = Mid(page_details, position + 8)
-            position = InStr(1, page_details, "&", 1)
+            position = InStr(1, page_details, "&", CompareMethod.Text)
             If position Then
                 page_details = Mid(page_details, 1, position - 1)
             End If
             pageid = CInt(Trim(page_details))
         End If
         If pageid = 0 Then
-            Dim tempV, g As Object
-            tempV = Split(page_details, "/")
-            g = tempV(UBound(tempV))
-            pageid = CInt(Replace(g, ".aspx", ""))
+            Dim segments, lastSegment As Object
+            segments = Split(page_details, "/")
+            lastSegment = segments(UBound(segments))
+            pageid = CInt(Replace(lastSegment, ".aspx", ""))
         End If
 
         Return pageid

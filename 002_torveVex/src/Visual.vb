@@ -402,10 +402,10 @@ Public Class texto
         fontName.Items.Clear()
 
         Dim myfont As New InstalledFontCollection
-        For Each So As FontFamily In myfont.Families
+        For Each family As FontFamily In myfont.Families
             Dim li As New ListItem
-            li.Value = So.Name
-            li.Text = So.Name
+            li.Value = family.Name
+            li.Text = family.Name
             fontName.Items.Add(li)
         Next
         DataBind()
@@ -485,10 +485,10 @@ Public Class hyperlink
             If InStr(txt, "phoneto:") > 0 Then link_type = "phoneto:"
         End If
 
-        Dim litame As New torveVex.MJIDE.HyperlinkTreeView
-        litame.prefixList(prefix, link_type)
-        litame.targetList(target, mytarget)
-        sitemap.Text = litame.GetFolderTree()
+        Dim linkTree As New torveVex.MJIDE.HyperlinkTreeView
+        linkTree.prefixList(prefix, link_type)
+        linkTree.targetList(target, mytarget)
+        sitemap.Text = linkTree.GetFolderTree()
         DataBind()
     End Sub
 

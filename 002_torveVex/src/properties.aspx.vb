@@ -278,18 +278,18 @@ Public Class properties
     Function extractID()
         Dim i As Integer = 0
         Dim action = Request("page_details")
-        Dim pre = InStr(1, action, "info_id=", vbTextCompare)
-        If (pre > 0) Then
-            action = Mid(action, (pre + 8))
-            pre = InStr(1, action, "&", vbTextCompare)
-            If (pre > 0) Then
-                action = Mid(action, 1, (pre - 1))
+        Dim position = InStr(1, action, "info_id=", vbTextCompare)
+        If (position > 0) Then
+            action = Mid(action, (position + 8))
+            position = InStr(1, action, "&", vbTextCompare)
+            If (position > 0) Then
+                action = Mid(action, 1, (position - 1))
             End If
             i = Trim(action)
         End If
         If (i = 0) Then
-            Dim ay = Split(action, "/")
-            Dim strlast = ay(UBound(ay))
+            Dim segments = Split(action, "/")
+            Dim strlast = segments(UBound(segments))
             i = Replace(strlast, ".aspx", "")
         End If
         Return i

@@ -52,10 +52,10 @@ Public Class properties_type
 		Dim strSql As Object, newinfo_type As Integer
 		strSql = "select max(info_type) as max_info_type from drarario_info_type where site_id=" & site_id
 
-		Dim rs1 as new Recordset
-		rs1.open(strSql, False, False)
-		newinfo_type = rs1("max_info_type")
-		rs1.close()
+		Dim rs as new Recordset
+		rs.open(strSql, False, False)
+		newinfo_type = rs("max_info_type")
+		rs.close()
 
 		if newinfo_type > 0 then 
 			newinfo_type = newinfo_type + 1
