@@ -1,6 +1,6 @@
 Imports System.Net
 
-' Manager access and the licence (issue 3), through served copies whose licence stand-in refuses every call.
+' Manager access and the licence, through served copies whose licence stand-in refuses every call.
 Public Class AccessTests
     Implements IClassFixture(Of AccessTests.Installed)
 
