@@ -1,7 +1,6 @@
 Option Compare Text
 Imports System.Data.SqlClient
 Imports System.WEb.UI.WebControls
-Imports RALRAREX.Controls.PhotoEngine
 
 Public Class FilterPhoto
     Inherits iChangePage

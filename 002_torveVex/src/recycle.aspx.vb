@@ -4,7 +4,6 @@ Imports System.ComponentModel
 Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
-Imports torveVex.templateTags
 
 Public Class recycle
 	Inherits iChangePage 

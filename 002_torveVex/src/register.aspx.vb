@@ -7,7 +7,6 @@ Imports System.Web.UI.WebControls
 Imports torveVex.TaldaTo
 Imports torveVex.MJsecurity
 Imports torveVex.MJIDE
-Imports torveVex.MJconstants
 Imports torveVex.il.co.drarario.license
 
 

@@ -6,7 +6,6 @@ Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports Microsoft.Win32
 Imports torveVex.TaldaTo
-Imports torveVex.MJConstants
 Imports torveVex.MJsecurity
 Imports torveVex.il.co.drarario.license
 

@@ -3,7 +3,6 @@ Option Compare Text
 Imports System.Web
 Imports System.Text.RegularExpressions
 Imports torveVex.TaldaTo
-Imports torveVex.MJLIB
 
 Namespace MJLOG
 

@@ -2,7 +2,6 @@ Option Compare Text
 
 Imports System.Web
 Imports system.security.cryptography
-Imports torveVex.MJsys
 Imports torveVex.MJsecurity
 
 Namespace MelvoLio

@@ -1,10 +1,7 @@
 Imports System.Web.UI.HtmlControls
 Imports System.Web.UI.WebControls
-Imports System.EnterpriseServices
 Imports System.Security.Cryptography
 Imports System.Web
-
-Imports ADODB
 
 Namespace TaldaTo
 <System.ComponentModel.DefaultProperty("value")> Public Class itemData

@@ -2,9 +2,6 @@ Option Compare Text
 Option Explicit On 
 Imports System.Web.UI
 Imports System.Web
-Imports torveVex.data_config
-Imports torveVex.show_hide_Class
-Imports torveVex.superCurrentUser
 Namespace pageControls
     Public Class ImageControlEdit
         Inherits System.Web.UI.Control
