@@ -27,7 +27,7 @@ Public Class countries
 
         Response.ContentType = "text/xml"
 
-        Dim devlAR(100)
+        Dim colorAR(100)
 
         Dim theday = Request("theday")
         Dim themonth = Request("themonth")
@@ -51,27 +51,27 @@ Public Class countries
 
         Response.Write("<graph caption='Countries' subCaption='' yaxisname='Number of visits' xaxisname='' numdivlines='2' zeroPlaneColor='333333' zeroPlaneAlpha='40'  canvasbgcolor='FFC700' gridbgcolor='FFECAA' hovercapbg='FFECAA' hovercapborder='F47E00' divlinecolor='F47E00'>")
 
-        devlAR(0) = "33FF66"
-        devlAR(1) = "FF6600"
-        devlAR(2) = "3399FF"
-        devlAR(3) = "009966"
-        devlAR(4) = "CC3399"
-        devlAR(5) = "FFCC33"
-        devlAR(6) = "6699CC"
-        devlAR(7) = "CC3366"
-        devlAR(8) = "33FF66"
-        devlAR(9) = "FF6600"
-        devlAR(10) = "3399FF"
-        devlAR(11) = "009966"
-        devlAR(12) = "CC3399"
-        devlAR(13) = "FFCC33"
-        devlAR(14) = "6699CC"
-        devlAR(15) = "CC3366"
-        devlAR(16) = "33FF66"
-        devlAR(17) = "FF6600"
-        devlAR(18) = "3399FF"
-        devlAR(19) = "009966"
-        devlAR(20) = "CC3399"
+        colorAR(0) = "33FF66"
+        colorAR(1) = "FF6600"
+        colorAR(2) = "3399FF"
+        colorAR(3) = "009966"
+        colorAR(4) = "CC3399"
+        colorAR(5) = "FFCC33"
+        colorAR(6) = "6699CC"
+        colorAR(7) = "CC3366"
+        colorAR(8) = "33FF66"
+        colorAR(9) = "FF6600"
+        colorAR(10) = "3399FF"
+        colorAR(11) = "009966"
+        colorAR(12) = "CC3399"
+        colorAR(13) = "FFCC33"
+        colorAR(14) = "6699CC"
+        colorAR(15) = "CC3366"
+        colorAR(16) = "33FF66"
+        colorAR(17) = "FF6600"
+        colorAR(18) = "3399FF"
+        colorAR(19) = "009966"
+        colorAR(20) = "CC3399"
 
         sql = "SELECT countryLONG, COUNT (" & xtable_name & ".ip_address) AS number_of_visits "
         sql = sql & " FROM " & xtable_name
@@ -97,7 +97,7 @@ Public Class countries
                 If i = 0 Then
                     Response.Write("isSliced='1' ")
                 End If
-                Response.Write("name='" & System.Security.SecurityElement.Escape(.field("countryLONG")) & "' value='" & CInt(.field("number_of_visits")) & "' color='" & devlAR(i Mod 21) & "'/> ")
+                Response.Write("name='" & System.Security.SecurityElement.Escape(.field("countryLONG")) & "' value='" & CInt(.field("number_of_visits")) & "' color='" & colorAR(i Mod 21) & "'/> ")
 
                 i = i + 1
                 .movenext()
@@ -200,7 +200,7 @@ Public Class main_chart
 
         Dim i
 
-        Dim devlAR(100)
+        Dim colorAR(100)
 
         Dim recordset As TaldaTo.recordset
         Dim theday = Request("theday"), SQL, group_by
@@ -282,27 +282,27 @@ Public Class main_chart
 
         Response.Write("<graph caption='" & caption & "' subCaption='' yaxisname='Number Of Visits' xaxisname='" & xaxisname & "' numdivlines='2' zeroPlaneColor=""333333"" zeroPlaneAlpha='40'  canvasbgcolor='FFC700' gridbgcolor='FFECAA' hovercapbg='FFECAA' hovercapborder='F47E00' divlinecolor='F47E00'>")
 
-        devlAR(0) = "33FF66"
-        devlAR(1) = "FF6600"
-        devlAR(2) = "3399FF"
-        devlAR(3) = "009966"
-        devlAR(4) = "CC3399"
-        devlAR(5) = "FFCC33"
-        devlAR(6) = "6699CC"
-        devlAR(7) = "CC3366"
-        devlAR(8) = "33FF66"
-        devlAR(9) = "FF6600"
-        devlAR(10) = "3399FF"
-        devlAR(11) = "009966"
-        devlAR(12) = "CC3399"
-        devlAR(13) = "FFCC33"
-        devlAR(14) = "6699CC"
-        devlAR(15) = "CC3366"
-        devlAR(16) = "33FF66"
-        devlAR(17) = "FF6600"
-        devlAR(18) = "3399FF"
-        devlAR(19) = "009966"
-        devlAR(20) = "CC3399"
+        colorAR(0) = "33FF66"
+        colorAR(1) = "FF6600"
+        colorAR(2) = "3399FF"
+        colorAR(3) = "009966"
+        colorAR(4) = "CC3399"
+        colorAR(5) = "FFCC33"
+        colorAR(6) = "6699CC"
+        colorAR(7) = "CC3366"
+        colorAR(8) = "33FF66"
+        colorAR(9) = "FF6600"
+        colorAR(10) = "3399FF"
+        colorAR(11) = "009966"
+        colorAR(12) = "CC3399"
+        colorAR(13) = "FFCC33"
+        colorAR(14) = "6699CC"
+        colorAR(15) = "CC3366"
+        colorAR(16) = "33FF66"
+        colorAR(17) = "FF6600"
+        colorAR(18) = "3399FF"
+        colorAR(19) = "009966"
+        colorAR(20) = "CC3399"
 
 
         'Iterate through the data
@@ -310,7 +310,7 @@ Public Class main_chart
             Case "day"
                 For i = 0 To 23
 
-                    Dim col = devlAR(i Mod 21)
+                    Dim col = colorAR(i Mod 21)
 
                     If Not recordset.eof Then
                         If i = CInt(recordset("thehour")) Then
@@ -325,7 +325,7 @@ Public Class main_chart
                 i = 1
                 While Not recordset.eof
 
-                    Dim col = devlAR(i Mod 21)
+                    Dim col = colorAR(i Mod 21)
 
                     Response.Write("<set name='" & recordset("theday") & "/" & recordset("themonth") & "' link=""javascript:filter('theday'," & recordset("theday") & ");"" value='" & recordset("number_of_visits") & "' color='" & col & "'/>")
 
@@ -338,7 +338,7 @@ Public Class main_chart
                 i = 1
                 While Not recordset.eof
 
-                    Dim col = devlAR(i Mod 21)
+                    Dim col = colorAR(i Mod 21)
 
                     Response.Write("<set name='" & recordset("theday") & "' link=""javascript:filter('theday'," & recordset("theday") & ");"" value='" & recordset("number_of_visits") & "' color='" & col & "'/>")
 
@@ -352,7 +352,7 @@ Public Class main_chart
                 i = 1
                 While Not recordset.eof
 
-                    Dim col = devlAR(i Mod 21)
+                    Dim col = colorAR(i Mod 21)
 
                     Response.Write("<set name='" & recordset("themonth") & "' link=""javascript:filter('themonth'," & recordset("themonth") & ");"" value='" & recordset("number_of_visits") & "' color='" & col & "'/>")
 

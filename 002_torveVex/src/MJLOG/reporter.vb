@@ -343,7 +343,7 @@ Public Class reporter
 
     Function reportListLinks(ByVal requestedReports) As String
         Dim n As Object = 0
-        Dim report_name, info_url, desc, x, report_type, boers, arr
+        Dim report_name, info_url, desc, x, report_type, arr
         Dim line As String
         For x = 0 To UBound(reportsARR) - 1
             arr = Split(reportsARR(x), ",")
@@ -352,7 +352,7 @@ Public Class reporter
             info_url = arr(2)
             report_type = arr(3)
             If InStr(1, requestedReports, report_name & ",") > 0 Then
-                line = line & " <td WIDTH=""26%""><a HREF=""#" & report_name & """ CLASS=""report_links"" onClick=""panel('" & report_name & "_panel','" & info_url & boers & "');"">" & desc & "</a></td>"
+                line = line & " <td WIDTH=""26%""><a HREF=""#" & report_name & """ CLASS=""report_links"" onClick=""panel('" & report_name & "_panel','" & info_url & "');"">" & desc & "</a></td>"
                 If n Mod 3 = 0 And n > 0 Then
 
                     line = line & " </tr><tr>"

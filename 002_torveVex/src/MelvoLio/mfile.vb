@@ -76,7 +76,7 @@ Namespace MelvoLio
             End Set
         End Property
 
-        Public Function d()
+        Public Function load()
             Dim _context As HttpContext = HttpContext.Current
             If _context.Request("file_name") <> "" Then
                 _file_name = Trim(_context.Request("file_name"))
@@ -87,7 +87,7 @@ Namespace MelvoLio
             End If
         End Function
 
-        Public Function d(ByVal upload_id)
+        Public Function load(ByVal upload_id)
             Dim _context As HttpContext = HttpContext.Current
             Dim strSql As Object
             strSql = "select * from drarario_upload_manager where upload_id=" & upload_id
