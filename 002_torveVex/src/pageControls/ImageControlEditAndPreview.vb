@@ -25,10 +25,8 @@ Namespace pageControls
         ''' </summary>
         Private Function editing_str() As String
             Dim oContext As HttpContext = HttpContext.Current
-            Dim edit_str As String
             If oContext.Session("manager") <> "" And oContext.Session("edit_mode") <> "disable" Then
-                edit_str = "contentEditable=""true"" style=""  border: 1px #006699 dashed; width: 100%"""
-                Return edit_str
+                Return "contentEditable=""true"" style=""  border: 1px #006699 dashed; width: 100%"""
             End If
         End Function
         Public Property ControlName() As String
